@@ -103,7 +103,7 @@ Public NotInheritable Class ConnectionConfiguration
                     Dim connection As ConnectionStringSettings = section.ConnectionStrings(index)
                     ' Entries with no source file are never loaded into the table, so they are
                     ' skipped here too.
-                    If String.IsNullOrEmpty(connection.ElementInformation.Source) Then
+                    If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                         Continue For
                     End If
                     ' if connection is not in the source list then typed in ConfigEditor manually, untouch it
@@ -222,7 +222,7 @@ Public NotInheritable Class ConnectionConfiguration
 
         For Each connection As ConnectionStringSettings In section.ConnectionStrings
             ' skip all user strings
-            If String.IsNullOrEmpty(connection.ElementInformation.Source) Then
+            If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                 Continue For
             End If
 

@@ -163,6 +163,8 @@ Public Class FormConnectionManager
       ' Widths are fitted to content once data is bound. The change column is then reset to 25,
       ' since this loop would size it too.
       column.Width = column.GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCells, False)
+      ' Mono answers the column's minimum width here; the grid's own resize measures the cells.
+      If column.Width <= column.MinimumWidth Then TableConnections.AutoResizeColumn(column.Index, DataGridViewAutoSizeColumnMode.AllCells)
     Next
     Try
       ' The "..." button text uses a smaller font. If that font cannot be created, the default

@@ -192,12 +192,12 @@ Public Class FormSettings
         SaveSettingsProperty("Location", form.Location)
         SaveSettingsProperty("Size", form.Size)
       End If
-      [Default].Save()
 
       For Each c As Control In form.Controls
         SaveControl(c)
       Next
-      ' The second Save persists the values that SaveControl wrote.
+      ' One Save persists the bounds and the values that SaveControl wrote; under Mono a second
+      ' Save dropped the values that the first one wrote.
       [Default].Save()
 
     Catch e As ArgumentException
