@@ -115,7 +115,13 @@ Friend NotInheritable Class DbProviderList
         Dim oledbDic As New Dictionary(Of String, String)
 
         Dim enumerator As New OleDb.OleDbEnumerator()
-        Dim tbl As DataTable = enumerator.GetElements()
+        Dim tbl As DataTable
+        Try
+            tbl = enumerator.GetElements()
+        Catch ex As NotImplementedException
+            ' A platform without OLE DB, such as Mono, has no OLE DB providers to list.
+            Return oledbDic
+        End Try
         For Each row As DataRow In tbl.Rows
             Const SourcesType As Integer = 1
             If CInt(row("SOURCES_TYPE")) = SourcesType Then

@@ -1,0 +1,26 @@
+Imports System.Configuration
+
+' Tests share the program's static state (provider cache, last status, localization).
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Friend Module TestSupport
+    Friend ReadOnly Property MySqlTestConnection As String
+        Get
+            Return ConfigurationManager.AppSettings("MySqlTestConnection")
+        End Get
+    End Property
+
+    Friend Function TempFile(ByVal name As String, ByVal text As String) As String
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cmtests", Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(folder)
+        Dim fileName As String = IO.Path.Combine(folder, name)
+        If text IsNot Nothing Then IO.File.WriteAllText(fileName, text)
+        Return fileName
+    End Function
+
+    Friend Sub Pump()
+        For i As Integer = 1 To 5
+            Application.DoEvents()
+        Next
+    End Sub
+End Module
