@@ -338,7 +338,7 @@ Public Class DbDataTypes
                                 If RemainderLength > 4000 Then
                                     RemainderLength = 4000
                                 End If
-                                If nextpart + RemainderLength < s.Length AndAlso s.Substring(nextpart + RemainderLength) = vbLf AndAlso s.Substring(nextpart + RemainderLength - 1) = vbCr Then
+                                If nextpart + RemainderLength < s.Length AndAlso s.Substring(nextpart + RemainderLength, 1) = vbLf AndAlso s.Substring(nextpart + RemainderLength - 1, 1) = vbCr Then
                                     RemainderLength = RemainderLength - 1
                                 End If
                                 If result.Length > 0 Then

@@ -90,7 +90,7 @@ Public NotInheritable Class DbSqlParser
 			' This drops an alias written without AS, as long as the last space is not inside
 			' brackets. "dbo.Orders o" becomes "dbo.Orders".
 			If result.LastIndexOf(" "c) > result.LastIndexOf("]"c) Then
-				result = result.Substring(0, result.IndexOf(" "c)).TrimEnd()
+				result = result.Substring(0, result.LastIndexOf(" "c)).TrimEnd()
 			End If
 			' Traiter le cas au niveau des ; en fin de select  
 			If result.IndexOf(";"c) > 0 Then
