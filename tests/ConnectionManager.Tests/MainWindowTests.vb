@@ -1,0 +1,169 @@
+Imports System.Xml.Linq
+
+Public Class MainWindowTests
+    Private Const Sample As String = "<?xml version=""1.0"" encoding=""utf-8""?>
+<configuration>
+  <configSections>
+    <section name=""disabledConnectionStrings"" type=""System.Configuration.ConnectionStringsSection, System.Configuration, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a"" />
+  </configSections>
+  <connectionStrings>
+    <add name=""Main"" connectionString=""Server=db;Database=shop;Uid=u;Pwd=p"" providerName=""MySql.Data.MySqlClient"" />
+    <add name=""Orders"" connectionString=""Data Source=srv;Initial Catalog=Orders;Integrated Security=SSPI"" providerName=""System.Data.SqlClient"" />
+  </connectionStrings>
+  <disabledConnectionStrings>
+    <add name=""Old"" connectionString=""Data Source=old;Initial Catalog=Old;Integrated Security=SSPI"" providerName=""System.Data.SqlClient"" />
+  </disabledConnectionStrings>
+</configuration>"
+
+    Private Shared Function OpenForm(ByVal fileName As String) As FormConnectionManager
+        Dim form As New FormConnectionManager()
+        form.FileName = fileName
+        form.Show()
+        Pump()
+        ' Load names the file from the command line once the title is read; set it again here.
+        form.FileName = fileName
+        Return form
+    End Function
+
+    Private Shared Function Names(ByVal fileName As String, ByVal section As String) As String()
+        Dim element As XElement = XDocument.Load(fileName).Root.Element(section)
+        If element Is Nothing Then Return Nothing
+        Return element.Elements("add").Select(Function(e) e.Attribute("name").Value).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub OpenListsEnabledAndDisabledRowsAndNamesTheFile()
+        Dim fileName As String = TempFile("web.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            Dim rows = form.ConnectionStrings.Rows.Cast(Of DataRow)().ToDictionary(Function(r) CStr(r("Name")), Function(r) CBool(r("Enabled")))
+            Assert.Equal(3, rows.Count)
+            Assert.True(rows("Main") AndAlso rows("Orders"))
+            Assert.False(rows("Old"))
+            Assert.EndsWith(" - web.config", form.Text)
+            Assert.Equal(fileName, form.ToolStripStatusLabel1.Text)
+            Assert.Equal(0, form.ToolStripComboBoxProtection.SelectedIndex)
+            ' Readable columns: the Mono width mend measures the cells.
+            Assert.True(form.ColumnProviderName.Width > TextRenderer.MeasureText("MySql.Data.MySqlClient", form.TableConnections.Font).Width)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveWritesRenameMoveAndDeleteBack()
+        Dim fileName As String = TempFile("app.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            Dim table As DataTable = form.ConnectionStrings
+            Dim main As DataRow = table.Select("Name = 'Main'")(0)
+            main("Name") = "Shop"
+            table.Select("Name = 'Orders'")(0)("Enabled") = False
+            table.Select("Name = 'Old'")(0).Delete()
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Shop"}, Names(fileName, "connectionStrings"))
+            Assert.Equal({"Orders"}, Names(fileName, "disabledConnectionStrings"))
+
+            ' Enabling the last disabled row removes the empty section.
+            form.ConnectionStrings.Select("Name = 'Orders'")(0)("Enabled") = True
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Orders", "Shop"}, Names(fileName, "connectionStrings").OrderBy(Function(n) n).ToArray())
+            Assert.Null(Names(fileName, "disabledConnectionStrings"))
+            Assert.Equal(2, form.ConnectionStrings.Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NewClearsAndReopenReadsTheFileAgain()
+        Dim fileName As String = TempFile("app.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            IO.File.WriteAllText(fileName, Sample.Replace("""Main""", """Changed"""))
+            form.MenuItemFileReopen.PerformClick()
+            Assert.Single(form.ConnectionStrings.Select("Name = 'Changed'"))
+            form.MenuItemFileNew.PerformClick()
+            Assert.Equal(0, form.ConnectionStrings.Rows.Count)
+            Assert.Null(form.FileName)
+            Assert.False(form.MenuItemFileReopen.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CopyGivesTabSeparatedRowsAndPasteAddsThem()
+        Dim fileName As String = TempFile("app.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            form.TableConnections.ClearSelection()
+            form.TableConnections.Rows(0).Selected = True
+            Assert.Equal("True" & vbTab & "Main" & vbTab & "MySql.Data.MySqlClient" & vbTab & "Server=db;Database=shop;Uid=u;Pwd=p" & Environment.NewLine,
+                         FormConnectionManager.GetTextForClipboard(form.TableConnections))
+
+            Dim columnCount As Integer = 0
+            Dim rows = FormConnectionManager.ParseClipboardText("a" & vbTab & "b" & vbCrLf & "c" & vbTab & "d" & vbTab & "e" & vbCrLf, columnCount)
+            Assert.Equal(2, rows.Count)
+            Assert.Equal(3, columnCount)
+
+            Clipboard.SetText("True" & vbTab & "Copied" & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=x" & vbCrLf &
+                              "False" & vbTab & "Copied2" & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=y")
+            form.TableConnections.ClearSelection()
+            form.TableConnections.CurrentCell = form.TableConnections(0, form.TableConnections.NewRowIndex)
+            form.TableConnections.CurrentCell.Selected = True
+            form.MenuItemEditPaste.PerformClick()
+            Assert.Single(form.ConnectionStrings.Select("Name = 'Copied'"))
+            form.ConnectionStrings.RejectChanges()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HelpFileIsFoundForTheCultureInTheHelpFolderFirst()
+        Dim folder As String = IO.Path.GetDirectoryName(TempFile("x", Nothing))
+        IO.Directory.CreateDirectory(IO.Path.Combine(folder, "help"))
+        For Each name As String In {"help\App-de.chm", "App-de.chm", "App.chm"}
+            IO.File.WriteAllText(IO.Path.Combine(folder, name.Replace("\"c, IO.Path.DirectorySeparatorChar)), "")
+        Next
+        Assert.Equal(folder & "\help\App-de.chm", AppHelp.FindHelpFile(folder, "App.chm", New Globalization.CultureInfo("de-DE")))
+        Assert.Equal(folder & "\App.chm", AppHelp.FindHelpFile(folder, "App", New Globalization.CultureInfo("fr-FR")))
+        Assert.Null(AppHelp.FindHelpFile(folder, "Other", Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub AboutBoxShowsTheTitle()
+        ConnectionConfiguration.AppTitle = "gConnectionManager x64"
+        Using about As New FormAbout()
+            about.Show()
+            Pump()
+            Assert.Equal("gConnectionManager x64", about.LabelTitle.Text)
+        End Using
+    End Sub
+
+    Private Class GridForm
+        Inherits Form
+        Friend Grid As New DataGridView() With {.Name = "Grid"}
+
+        Public Sub New()
+            Grid.Columns.Add("Column1", "Column1")
+            Controls.Add(Grid)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub WindowBoundsAndColumnWidthsComeBack()
+        Using form As New GridForm()
+            FormSettings.LoadFormState(form)
+            form.Grid.Columns(0).Width = 77
+            form.Show()
+            form.Location = New Point(40, 50)
+            form.Size = New Size(420, 310)
+            FormSettings.SaveFormState(form)
+        End Using
+        Using form As New GridForm()
+            form.StartPosition = FormStartPosition.Manual
+            FormSettings.LoadFormState(form)
+            Assert.Equal(New Rectangle(40, 50, 420, 310), form.Bounds)
+            Assert.Equal(77, form.Grid.Columns(0).Width)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LockedFileNeedsAdministratorRestart()
+        Dim fileName As String = TempFile("app.config", Sample)
+        Assert.False(AdminHelper.IsAdminRequired(fileName))
+        Using IO.File.Open(fileName, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+            Assert.True(AdminHelper.IsAdminRequired(fileName))
+        End Using
+    End Sub
+End Class
