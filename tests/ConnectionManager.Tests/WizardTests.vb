@@ -1,20 +1,127 @@
 Public Class WizardTests
+    Private Shared Function ProviderPage(ByVal wizard As FormConnect) As PageProvider
+        Return CType(wizard.PanelPages.Controls(0), PageProvider)
+    End Function
+
     <Fact>
     Public Sub MySqlConnectionGoesThroughThePagesAndComesBack()
         Using wizard As New FormConnect()
             wizard.ConnectionData.Connection.SetConnectionString("MySql.Data.MySqlClient", MySqlTestConnection)
             wizard.Show()
             Pump()
-            Dim buttons = wizard.PanelButtons.Controls
-            Console.WriteLine("next {0} ok {1}", wizard.ButtonNext.Enabled, wizard.ButtonOK.Enabled)
+            Assert.Equal("MySql.Data.MySqlClient", ProviderPage(wizard).ProviderList(ProviderPage(wizard).TableProviders.SelectedRows(0).Index).Provider.ProviderName)
+            Assert.False(wizard.ButtonOK.Enabled)
             wizard.ButtonNext.PerformClick()
             Pump()
-            Console.WriteLine("next {0} ok {1} {2}", wizard.ButtonNext.Enabled, wizard.ButtonOK.Enabled, DbLastExecuteStatus.LastMessage)
             wizard.ButtonOK.PerformClick()
-            Pump()
             Assert.Equal(DialogResult.OK, wizard.DialogResult)
-            Console.WriteLine(wizard.ConnectionData.Connection.DatabaseConnectionString)
             Assert.Equal("MySql.Data.MySqlClient", wizard.ConnectionData.Connection.DatabaseProvider.ProviderName)
+            Assert.EndsWith(";Database=cmtest", wizard.ConnectionData.Connection.DatabaseConnectionString)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ProviderListKeepsWizardProvidersInComparerOrder()
+        Using wizard As New FormConnect()
+            Dim providers As List(Of DbProvider) = ProviderPage(wizard).ProviderList.Select(Function(info) info.Provider).ToList()
+            Assert.Contains(providers, Function(p) p.ProviderName = "MySql.Data.MySqlClient")
+            Assert.Contains(providers, Function(p) p.ProviderName = "System.Data.SqlServerCe.4.0")
+            Assert.All(providers, Sub(p) Assert.True(p.ShowInConnectionWizard AndAlso p.Installed))
+            Assert.DoesNotContain(providers, Function(p) p.ProviderName = "System.Data.SqlClient")
+            For i As Integer = 1 To providers.Count - 1
+                Assert.True(New DbProviderComparer().Compare(providers(i - 1), providers(i)) < 0)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NextAndOkWaitForACompleteStep()
+        Using wizard As New FormConnect()
+            wizard.ConnectionData.Connection.SetConnectionString("MySql.Data.MySqlClient", MySqlTestConnection.Replace("cmpass", "wrong"))
+            wizard.Show()
+            Pump()
+            wizard.ButtonNext.PerformClick()
+            Pump()
+            Assert.False(wizard.ButtonNext.Enabled)
+            Assert.False(wizard.ButtonOK.Enabled)
+            wizard.ButtonOK.PerformClick()
+            Assert.Equal(DialogResult.None, wizard.DialogResult)
+            wizard.ConnectionData.Connection.Password = "cmpass"
+            Pump()
+            Assert.True(wizard.ButtonOK.Enabled)
+            wizard.ButtonBack.PerformClick()
+            Assert.True(wizard.ButtonNext.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SqlServerOleDbComesBackAsSqlClient()
+        Using wizard As New FormConnect()
+            wizard.ConnectionData.Connection.SetConnectionString(Nothing, "Provider=SQLOLEDB;Data Source=srv;Initial Catalog=Shop;Integrated Security=SSPI")
+            Assert.Equal("System.Data.SqlClient", wizard.ConnectionData.Connection.DatabaseProvider.ProviderName)
+            Assert.Equal("Data Source=srv;Initial Catalog=Shop;Integrated Security=SSPI", wizard.ConnectionData.Connection.DatabaseConnectionString)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Drives the modal wizard that the main window opens: the action runs once it is shown.
+    ''' </summary>
+    ''' <summary>
+    ''' Drives the modal wizards that the main window opens: each one shown takes the next
+    ''' action, or Cancel when none is left.
+    ''' </summary>
+    Private Shared Function OnWizards(ByVal ParamArray actions() As Action(Of FormConnect)) As IDisposable
+        Dim pending As New Queue(Of Action(Of FormConnect))(actions)
+        Dim seen As New HashSet(Of FormConnect)
+        Return New Threading.Timer(Sub()
+                                       Dim wizard As FormConnect = Application.OpenForms.OfType(Of FormConnect)().FirstOrDefault()
+                                       If wizard Is Nothing OrElse Not wizard.IsHandleCreated OrElse Not seen.Add(wizard) Then Return
+                                       Dim action As Action(Of FormConnect) = If(pending.Count > 0, pending.Dequeue(), Sub(w) w.ButtonCancel.PerformClick())
+                                       wizard.BeginInvoke(Sub()
+                                                              action(wizard)
+                                                              If wizard.Visible Then wizard.ButtonCancel.PerformClick()
+                                                          End Sub)
+                                   End Sub, Nothing, 200, 200)
+    End Function
+
+    ''' <summary>
+    ''' A mouse click on a cell, as the user enters it.
+    ''' </summary>
+    Private Shared Sub Click(ByVal grid As DataGridView, ByVal column As Integer, ByVal row As Integer)
+        Dim cell As Rectangle = grid.GetCellDisplayRectangle(column, row, False)
+        Dim args As New MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0)
+        For Each name As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {args})
+        Next
+        Pump()
+    End Sub
+
+    <Fact>
+    Public Sub ChangeButtonRunsTheWizardOnTheRow()
+        Dim fileName As String = TempFile("app.config", "<configuration><connectionStrings><add name=""Main"" connectionString=""Data Source=a"" providerName=""System.Data.SqlClient"" /></connectionStrings></configuration>")
+        Using form As New FormConnectionManager()
+            form.FileName = fileName
+            form.Show()
+            Pump()
+            Dim grid As DataGridView = form.TableConnections
+            ' Cancel changes nothing.
+            Using OnWizards()
+                Click(grid, form.ColumnChange.Index, 0)
+            End Using
+            Assert.Null(form.ConnectionStrings.GetChanges())
+
+            Using OnWizards(Sub(wizard)
+                                wizard.ConnectionData.Connection.SetConnectionString("MySql.Data.MySqlClient", MySqlTestConnection)
+                                wizard.ButtonNext.PerformClick()
+                                wizard.ButtonOK.PerformClick()
+                            End Sub)
+                Click(grid, form.ColumnChange.Index, 0)
+            End Using
+            Dim row As DataRow = form.ConnectionStrings.Rows(0)
+            Assert.Equal({"Main", "MySql.Data.MySqlClient"}, {row("Name"), row("ProviderName")})
+            Assert.Contains("Database=cmtest", CStr(row("ConnectionString")))
+            form.MenuItemFileSave.PerformClick()
+            Assert.Contains("providerName=""MySql.Data.MySqlClient""", IO.File.ReadAllText(fileName))
         End Using
     End Sub
 End Class

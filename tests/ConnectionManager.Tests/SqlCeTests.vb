@@ -1,0 +1,45 @@
+Public Class SqlCeTests
+    Private Const CeProvider As String = "System.Data.SqlServerCe.4.0"
+
+    <Fact>
+    Public Sub CreateTestCompactAndRepairADatabase()
+        Dim fileName As String = TempFile("shop.sdf", Nothing)
+        Dim connectionString As String = "Data Source='" & fileName & "';LCID=1033;Case Sensitive=False;Encrypt=True;Encryption mode=Platform Default;Password=secret"
+        Dim message As String = Nothing
+        Assert.True(DbSqlCeHelper.CreateDatabase(CeProvider, connectionString, message))
+        Assert.True(IO.File.Exists(fileName))
+        Assert.False(DbSqlCeHelper.CreateDatabase(CeProvider, connectionString, message))
+        Assert.Contains("already exists", message)
+
+        Dim connection As New DbObjectConnection()
+        connection.SetConnectionString(CeProvider, "Data Source=" & fileName & ";Password=secret")
+        Assert.Equal(DbExecuteStatus.Ok, DbLoader.TestConnection(connection, True, -1))
+        connection.Password = "wrong"
+        Assert.Equal(DbExecuteStatus.LoginNotFound, DbLoader.TestConnection(connection, True, -1))
+
+        Assert.True(DbSqlCeHelper.ExecuteEngineCommand(CeProvider, connectionString, "Compact", message))
+        Assert.True(DbSqlCeHelper.ExecuteEngineCommand(CeProvider, connectionString, "Repair", message))
+        Assert.False(DbSqlCeHelper.ExecuteEngineCommand(CeProvider, connectionString.Replace("secret", "wrong"), "Compact", message))
+    End Sub
+
+    <Fact>
+    Public Sub CreateDatabaseFormCreatesTheFileWithThePassword()
+        Dim fileName As String = TempFile("new", Nothing)
+        Using form As New FormCreateSqlServerCeDatabase()
+            form.Provider = DbProviders.SqlServerCeNetProvider
+            form.FileName = fileName
+            form.Show()
+            Pump()
+            form.TextBoxPassword.Text = "pw"
+            form.TextBoxConfirmPassword.Text = "pw"
+            form.ValidateChildren()
+            form.ButtonOK.PerformClick()
+            Assert.Equal(DialogResult.OK, form.DialogResult)
+            Assert.True(IO.File.Exists(fileName & ".sdf"))
+            Assert.Contains(";Encrypt=True;Encryption mode=Platform Default;Password=pw", form.ConnectionString)
+        End Using
+        Dim connection As New DbObjectConnection()
+        connection.SetConnectionString(CeProvider, "Data Source=" & fileName & ".sdf;Password=pw")
+        Assert.Equal(DbExecuteStatus.Ok, DbLoader.TestConnection(connection, True, -1))
+    End Sub
+End Class
