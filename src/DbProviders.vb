@@ -342,8 +342,9 @@ Public NotInheritable Class DbProviders
         LastConnectionString = connectionString
 
         ' A connection string equal to a cached ID, such as "System.Data.SqlClient" or
-        ' "Provider=SQLOLEDB", is found here without parsing.
-        If _ProviderInfoList.TryGetValue(connectionString, LastProvider) Then
+        ' "Provider=SQLOLEDB", is found here without parsing. A provider name alone goes to the
+        ' parser.
+        If Not String.IsNullOrEmpty(connectionString) AndAlso _ProviderInfoList.TryGetValue(connectionString, LastProvider) Then
             Return LastProvider
         End If
 
