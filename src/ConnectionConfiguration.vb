@@ -102,7 +102,8 @@ Public NotInheritable Class ConnectionConfiguration
                 For index As Integer = section.ConnectionStrings.Count - 1 To 0 Step -1
                     Dim connection As ConnectionStringSettings = section.ConnectionStrings(index)
                     ' Entries with no source file are never loaded into the table, so they are
-                    ' skipped here too.
+                    ' skipped here too. Mono gives no source for any entry; there an entry counts
+                    ' when it is present in the opened file.
                     If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                         Continue For
                     End If
@@ -221,7 +222,7 @@ Public NotInheritable Class ConnectionConfiguration
         End If
 
         For Each connection As ConnectionStringSettings In section.ConnectionStrings
-            ' skip all user strings
+            ' skip all user strings (under Mono, those not present in the opened file)
             If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                 Continue For
             End If
