@@ -38,8 +38,17 @@ Public Class SqlCeTests
             Assert.True(IO.File.Exists(fileName & ".sdf"))
             Assert.Contains(";Encrypt=True;Encryption mode=Platform Default;Password=pw", form.ConnectionString)
         End Using
-        Dim connection As New DbObjectConnection()
-        connection.SetConnectionString(CeProvider, "Data Source=" & fileName & ".sdf;Password=pw")
-        Assert.Equal(DbExecuteStatus.Ok, DbLoader.TestConnection(connection, True, -1))
+        ' The wizard's connection page takes the new file and hands it back.
+        Using wizard As New FormConnect()
+            wizard.ConnectionData.Connection.SetConnectionString(CeProvider, "Data Source=" & fileName & ".sdf;Password=pw")
+            wizard.Show()
+            Pump()
+            wizard.ButtonNext.PerformClick()
+            Pump()
+            wizard.ButtonOK.PerformClick()
+            Assert.Equal(DialogResult.OK, wizard.DialogResult)
+            Assert.Equal(CeProvider, wizard.ConnectionData.Connection.DatabaseProvider.ProviderName)
+            Assert.Equal("Data Source=" & fileName & ".sdf;Password=pw", wizard.ConnectionData.Connection.DatabaseConnectionString)
+        End Using
     End Sub
 End Class
