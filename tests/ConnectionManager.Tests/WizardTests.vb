@@ -64,9 +64,6 @@ Public Class WizardTests
     End Sub
 
     ''' <summary>
-    ''' Drives the modal wizard that the main window opens: the action runs once it is shown.
-    ''' </summary>
-    ''' <summary>
     ''' Drives the modal wizards that the main window opens: each one shown takes the next
     ''' action, or Cancel when none is left.
     ''' </summary>
