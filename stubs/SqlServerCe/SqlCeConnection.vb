@@ -68,8 +68,7 @@ Namespace System.Data.SqlServerCe
             If String.IsNullOrEmpty(Setting("Data Source")) OrElse Not IO.File.Exists(DataSource) Then
                 Throw New SqlCeException(String.Format("The database file cannot be found. Check the path to the database. [ Data Source = {0} ]", Setting("Data Source")), -2147467259, 25046)
             End If
-            Inner.ConnectionString = New DbConnectionStringBuilder() From {{"Data Source", DataSource}, {"Version", "3"}}.ConnectionString
-            Inner.Open()
+            OpenFile()
             Dim stored As Object
             Using command As New SqliteCommand("SELECT Hash FROM " & PasswordTable, Inner)
                 Try
@@ -83,6 +82,14 @@ Namespace System.Data.SqlServerCe
                 Inner.Close()
                 Throw New SqlCeException("The specified password does not match the database password. [ Data Source = " & Setting("Data Source") & " ]", -2147217843, 25028)
             End If
+        End Sub
+
+        ''' <summary>
+        ''' Opens the SQLite file that stands for the database, with no password check.
+        ''' </summary>
+        Friend Sub OpenFile()
+            Inner.ConnectionString = New DbConnectionStringBuilder() From {{"Data Source", DataSource}, {"Version", "3"}}.ConnectionString
+            Inner.Open()
         End Sub
 
         Public Overrides Sub Close()

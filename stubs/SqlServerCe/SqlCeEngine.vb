@@ -22,8 +22,7 @@ Namespace System.Data.SqlServerCe
             Mono.Data.Sqlite.SqliteConnection.CreateFile(Connection.DataSource)
             Dim password As String = Connection.Setting("Password")
             If String.IsNullOrEmpty(password) Then Return
-            Connection.Inner.ConnectionString = New DbConnectionStringBuilder() From {{"Data Source", Connection.DataSource}, {"Version", "3"}}.ConnectionString
-            Connection.Inner.Open()
+            Connection.OpenFile()
             Using command As DbCommand = Connection.Inner.CreateCommand()
                 command.CommandText = "CREATE TABLE " & SqlCeConnection.PasswordTable & " (Hash TEXT NOT NULL)"
                 command.ExecuteNonQuery()
