@@ -448,7 +448,7 @@ Public Class FormConnectionManager
     ' A row filled by the wizard is always enabled, and an empty name gets one generated with the
     ' "New" prefix.
     Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnEnable.Index).Value = True
-    If IsDBNull(Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value) Then
+    If GetCellStringValue(Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value) Is Nothing Then
       Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value = ConnectionConfiguration.GetNewName(Me.ConnectionStrings, "Name", "New")
     End If
 
@@ -557,6 +557,13 @@ Public Class FormConnectionManager
 
     Select Case (e.ColumnIndex)
       Case Me.ColumnProviderName.Index, Me.ColumnConnectionString.Index
+        ' Mono enters its unbound placeholder first and then adds the new item, entering it again;
+        ' the wizard waits for that row. Mono adds the item cleanly only when the current cell
+        ' stands on a data row, so the cell goes to the row above first.
+        If Me.TableConnections.Rows(e.RowIndex).DataBoundItem Is Nothing Then
+          If e.RowIndex > 0 Then Me.TableConnections.CurrentCell = Me.TableConnections.Rows(e.RowIndex - 1).Cells(e.ColumnIndex)
+          Exit Select
+        End If
         ' Need change a connection only when the user enters the last row
         If (e.RowIndex = Me.TableConnections.NewRowIndex OrElse CType(Me.TableConnections.Rows(e.RowIndex).DataBoundItem, DataRowView).IsNew) Then
           ' Paste sets this flag so that filling cells does not open the wizard for each new row.

@@ -93,13 +93,25 @@ Public Class WizardTests
         Pump()
     End Sub
 
+    ''' <summary>
+    ''' The main window on a file with the one row "Main".
+    ''' </summary>
+    Private Shared Function ShowMainWindow() As FormConnectionManager
+        Dim form As New FormConnectionManager() With {.FileName = TempFile("app.config", "<configuration><connectionStrings><add name=""Main"" connectionString=""Data Source=a"" providerName=""System.Data.SqlClient"" /></connectionStrings></configuration>")}
+        form.Show()
+        Pump()
+        Return form
+    End Function
+
+    Private Shared ReadOnly FinishWithMySql As Action(Of FormConnect) = Sub(wizard)
+                                                                            wizard.ConnectionData.Connection.SetConnectionString("MySql.Data.MySqlClient", MySqlTestConnection)
+                                                                            wizard.ButtonNext.PerformClick()
+                                                                            wizard.ButtonOK.PerformClick()
+                                                                        End Sub
+
     <Fact>
     Public Sub ChangeButtonRunsTheWizardOnTheRow()
-        Dim fileName As String = TempFile("app.config", "<configuration><connectionStrings><add name=""Main"" connectionString=""Data Source=a"" providerName=""System.Data.SqlClient"" /></connectionStrings></configuration>")
-        Using form As New FormConnectionManager()
-            form.FileName = fileName
-            form.Show()
-            Pump()
+        Using form As FormConnectionManager = ShowMainWindow()
             Dim grid As DataGridView = form.TableConnections
             ' Cancel changes nothing.
             Using OnWizards()
@@ -107,18 +119,37 @@ Public Class WizardTests
             End Using
             Assert.Null(form.ConnectionStrings.GetChanges())
 
-            Using OnWizards(Sub(wizard)
-                                wizard.ConnectionData.Connection.SetConnectionString("MySql.Data.MySqlClient", MySqlTestConnection)
-                                wizard.ButtonNext.PerformClick()
-                                wizard.ButtonOK.PerformClick()
-                            End Sub)
+            Using OnWizards(FinishWithMySql)
                 Click(grid, form.ColumnChange.Index, 0)
             End Using
             Dim row As DataRow = form.ConnectionStrings.Rows(0)
             Assert.Equal({"Main", "MySql.Data.MySqlClient"}, {row("Name"), row("ProviderName")})
             Assert.Contains("Database=cmtest", CStr(row("ConnectionString")))
             form.MenuItemFileSave.PerformClick()
-            Assert.Contains("providerName=""MySql.Data.MySqlClient""", IO.File.ReadAllText(fileName))
+            Assert.Contains("providerName=""MySql.Data.MySqlClient""", IO.File.ReadAllText(form.FileName))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EnteringTheNewRowRunsTheWizardOnce()
+        ' Cancel: one wizard, and the table is as it was.
+        Using form As FormConnectionManager = ShowMainWindow()
+            Dim shown As Integer = 0
+            Using OnWizards(Sub(wizard) shown += 1, Sub(wizard) shown += 1)
+                Click(form.TableConnections, form.ColumnProviderName.Index, form.TableConnections.NewRowIndex)
+            End Using
+            Assert.Equal(1, shown)
+            Assert.Null(form.ConnectionStrings.GetChanges())
+        End Using
+
+        ' OK adds an enabled row with a generated name.
+        Using form As FormConnectionManager = ShowMainWindow()
+            Using OnWizards(FinishWithMySql)
+                Click(form.TableConnections, form.ColumnProviderName.Index, form.TableConnections.NewRowIndex)
+            End Using
+            Assert.Equal(2, form.ConnectionStrings.Rows.Count)
+            Dim row As DataRow = form.ConnectionStrings.Rows(1)
+            Assert.Equal({"New1", "MySql.Data.MySqlClient", True}, {row("Name"), row("ProviderName"), row("Enabled")})
         End Using
     End Sub
 End Class
