@@ -15,16 +15,6 @@ Public Class MainWindowTests
   </disabledConnectionStrings>
 </configuration>"
 
-    Private Shared Function OpenForm(ByVal fileName As String) As FormConnectionManager
-        Dim form As New FormConnectionManager()
-        form.FileName = fileName
-        form.Show()
-        Pump()
-        ' Load names the file from the command line once the title is read; set it again here.
-        form.FileName = fileName
-        Return form
-    End Function
-
     Private Shared Function Names(ByVal fileName As String, ByVal section As String) As String()
         Dim element As XElement = XDocument.Load(fileName).Root.Element(section)
         If element Is Nothing Then Return Nothing

@@ -32,10 +32,7 @@ Public Class ProtectionTests
     <EncryptedData><add name=""Main"" connectionString=""Data Source=a"" providerName=""System.Data.SqlClient"" /></EncryptedData>
   </connectionStrings>
 </configuration>")
-        Using form As New FormConnectionManager()
-            form.FileName = fileName
-            form.Show()
-            Pump()
+        Using form As FormConnectionManager = OpenForm(fileName)
             Assert.Equal(3, form.ToolStripComboBoxProtection.SelectedIndex)
             Assert.Equal("PlainProvider", form.ToolStripComboBoxProtection.Text)
             form.ConnectionStrings.Rows(0)("Name") = "Renamed"

@@ -10,6 +10,16 @@ Friend Module TestSupport
         End Get
     End Property
 
+    Friend Function OpenForm(ByVal fileName As String) As FormConnectionManager
+        Dim form As New FormConnectionManager()
+        form.FileName = fileName
+        form.Show()
+        Pump()
+        ' Load names the file from the command line once the title is read; set it again here.
+        form.FileName = fileName
+        Return form
+    End Function
+
     Friend Function TempFile(ByVal name As String, ByVal text As String) As String
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cmtests", Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(folder)

@@ -97,10 +97,7 @@ Public Class WizardTests
     ''' The main window on a file with the one row "Main".
     ''' </summary>
     Private Shared Function ShowMainWindow() As FormConnectionManager
-        Dim form As New FormConnectionManager() With {.FileName = TempFile("app.config", "<configuration><connectionStrings><add name=""Main"" connectionString=""Data Source=a"" providerName=""System.Data.SqlClient"" /></connectionStrings></configuration>")}
-        form.Show()
-        Pump()
-        Return form
+        Return OpenForm(TempFile("app.config", "<configuration><connectionStrings><add name=""Main"" connectionString=""Data Source=a"" providerName=""System.Data.SqlClient"" /></connectionStrings></configuration>"))
     End Function
 
     Private Shared ReadOnly FinishWithMySql As Action(Of FormConnect) = Sub(wizard)
