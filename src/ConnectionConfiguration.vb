@@ -107,6 +107,9 @@ Public NotInheritable Class ConnectionConfiguration
                     If String.IsNullOrEmpty(connection.ElementInformation.Source) AndAlso Not connection.ElementInformation.IsPresent Then
                         Continue For
                     End If
+                    ' Mono writes back only the sections whose entries changed and drops the others;
+                    ' touching each entry of the file keeps its section.
+                    connection.ConnectionString = connection.ConnectionString
                     ' if connection is not in the source list then typed in ConfigEditor manually, untouch it
                     Dim changedDataRow As DataRow = Nothing
                     ' Entries with no matching table row are kept as they are. They are

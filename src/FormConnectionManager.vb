@@ -195,6 +195,8 @@ Public Class FormConnectionManager
 
     UpdateControls()
     FormSettings.LoadFormState(Me)
+    ' Mono's grid commits a new row outside its own error handling; the error comes here instead.
+    AddHandler Application.ThreadException, AddressOf Application_ThreadException
 
     TableConnections.Select()
   End Sub
@@ -371,7 +373,11 @@ Public Class FormConnectionManager
       End If
     End If
 
+    ' Mono's grid moves onto its new row while the reloaded table fills up and adds an item there,
+    ' which hides a loaded row; the new row is left out until the table is loaded.
+    Me.TableConnections.AllowUserToAddRows = False
     ConnectionConfiguration.OpenConfiguration(FileName, Me.ConnectionStrings, Me.ProtectionProviderName)
+    Me.TableConnections.AllowUserToAddRows = True
     ' Setting this property refreshes the protection combo box, so ProtectionProviderName must
     ' already hold the value read from the file.
     Me.ProtectionProviderNameAtOpen = Me.ProtectionProviderName ' Set initial value for ProtectionProviderNameAtOpen
@@ -421,7 +427,10 @@ Public Class FormConnectionManager
 
     ' Index 3 saves with the provider name read when the file was opened.
     Dim providerName As String = GetProtectionProviderName(Me.ToolStripComboBoxProtection.SelectedIndex, Me.ProtectionProviderNameAtOpen)
+    ' The save reloads the table (see OpenFile).
+    Me.TableConnections.AllowUserToAddRows = False
     ConnectionConfiguration.SaveConfiguration(Me.FileName, Me.ConnectionStrings, providerName)
+    Me.TableConnections.AllowUserToAddRows = True
     ' The chosen provider becomes the current one only after the save call returns.
     Me.ProtectionProviderName = providerName
   End Sub
@@ -555,15 +564,15 @@ Public Class FormConnectionManager
       Return
     End If
 
+    ' Mono enters its unbound placeholder first and then adds the new item, entering it again;
+    ' the wizard waits for that row. Mono adds the item cleanly only when the current cell
+    ' stands on a data row, so the cell goes to the row above first.
+    If Me.TableConnections.Rows(e.RowIndex).DataBoundItem Is Nothing Then
+      If e.RowIndex > 0 Then Me.TableConnections.CurrentCell = Me.TableConnections.Rows(e.RowIndex - 1).Cells(e.ColumnIndex)
+      Return
+    End If
     Select Case (e.ColumnIndex)
       Case Me.ColumnProviderName.Index, Me.ColumnConnectionString.Index
-        ' Mono enters its unbound placeholder first and then adds the new item, entering it again;
-        ' the wizard waits for that row. Mono adds the item cleanly only when the current cell
-        ' stands on a data row, so the cell goes to the row above first.
-        If Me.TableConnections.Rows(e.RowIndex).DataBoundItem Is Nothing Then
-          If e.RowIndex > 0 Then Me.TableConnections.CurrentCell = Me.TableConnections.Rows(e.RowIndex - 1).Cells(e.ColumnIndex)
-          Exit Select
-        End If
         ' Need change a connection only when the user enters the last row
         If (e.RowIndex = Me.TableConnections.NewRowIndex OrElse CType(Me.TableConnections.Rows(e.RowIndex).DataBoundItem, DataRowView).IsNew) Then
           ' Paste sets this flag so that filling cells does not open the wizard for each new row.
@@ -618,6 +627,19 @@ Public Class FormConnectionManager
           e.ThrowException = False
         End If
     End Select
+  End Sub
+
+  ''' <summary>
+  ''' Shows an error that Mono's grid lets through as its DataError would; any other error ends
+  ''' the program.
+  ''' </summary>
+  Private Sub Application_ThreadException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
+    Dim args As New DataGridViewDataErrorEventArgs(e.Exception, 0, 0, DataGridViewDataErrorContexts.Commit)
+    TableConnections_DataError(Me.TableConnections, args)
+    If args.ThrowException Then
+      Console.WriteLine(e.Exception)
+      Application.Exit()
+    End If
   End Sub
 
   Private Sub TableConnections_CellValidated(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.CellValidated

@@ -784,6 +784,7 @@ Partial Public Class PageConnectDB : Inherits PageBase : Implements INotifyPrope
             ' The password chosen for the new database goes into the password box, and from there
             ' into the connection through its binding.
             TextBoxPassword.Text = createSqlServerCEDatabase.Password
+            TextBoxPassword.DataBindings("Text").WriteValue()
             Me.IsFileNameSelected = True
 
             ConnectionData.Connection.FileName = Me.FileName

@@ -60,6 +60,29 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub SaveKeepsTheUnchangedSectionAndTheGridListsWhatTheFileHolds()
+        Dim fileName As String = TempFile("web.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            Dim saved As Func(Of String()) = Function() Names(fileName, "connectionStrings").Concat(If(Names(fileName, "disabledConnectionStrings"), {})).OrderBy(Function(n) n).ToArray()
+            Dim listed As Func(Of String()) = Function() form.TableConnections.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(form.ColumnName.Index).Value)).OrderBy(Function(n) n).ToArray()
+            form.ConnectionStrings.Select("Name = 'Main'")(0)("Name") = "Shop"
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Old"}, Names(fileName, "disabledConnectionStrings"))
+            Assert.Equal({"Old", "Orders", "Shop"}, saved())
+            Assert.Equal(saved(), listed())
+
+            form.ConnectionStrings.Select("Name = 'Old'")(0)("Enabled") = True
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Shop", "Orders", "Old"}, Names(fileName, "connectionStrings"))
+            Assert.Null(Names(fileName, "disabledConnectionStrings"))
+            Assert.Equal(saved(), listed())
+
+            form.MenuItemFileReopen.PerformClick()
+            Assert.Equal(saved(), listed())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NewClearsAndReopenReadsTheFileAgain()
         Dim fileName As String = TempFile("app.config", Sample)
         Using form As FormConnectionManager = OpenForm(fileName)

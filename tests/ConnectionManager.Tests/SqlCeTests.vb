@@ -51,4 +51,32 @@ Public Class SqlCeTests
             Assert.Equal("Data Source=" & fileName & ".sdf;Password=pw", wizard.ConnectionData.Connection.DatabaseConnectionString)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CreateDatabaseOnTheWizardPageConnectsWithItsPassword()
+        Dim fileName As String = TempFile("created.sdf", Nothing)
+        Using wizard As New FormConnect()
+            wizard.ConnectionData.Connection.SetConnectionString(CeProvider, "Data Source=" & fileName)
+            wizard.Show()
+            Pump()
+            wizard.ButtonNext.PerformClick()
+            Pump()
+            Dim create As Action(Of FormCreateSqlServerCeDatabase) = Sub(form)
+                                                                          form.TextBoxPassword.Text = "Pw123"
+                                                                          form.TextBoxConfirmPassword.Text = "Pw123"
+                                                                          form.ValidateChildren()
+                                                                          form.ButtonOK.PerformClick()
+                                                                      End Sub
+            Using New Threading.Timer(Sub()
+                                          Dim form As FormCreateSqlServerCeDatabase = Application.OpenForms.OfType(Of FormCreateSqlServerCeDatabase)().FirstOrDefault()
+                                          If form IsNot Nothing AndAlso form.IsHandleCreated AndAlso form.Visible Then form.BeginInvoke(create, form)
+                                      End Sub, Nothing, 200, 200)
+                CType(wizard.PanelPages.Controls(1), PageConnectDB).ButtonCreateDatabase.PerformClick()
+            End Using
+            Assert.True(IO.File.Exists(fileName))
+            Assert.True(wizard.ButtonOK.Enabled)
+            wizard.ButtonOK.PerformClick()
+            Assert.Equal("Data Source=" & fileName & ";Password=Pw123", wizard.ConnectionData.Connection.DatabaseConnectionString)
+        End Using
+    End Sub
 End Class
