@@ -634,6 +634,7 @@ Public Class FormConnectionManager
   ''' the program.
   ''' </summary>
   Private Sub Application_ThreadException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
+    If Me.IsDisposed Then Return
     Dim args As New DataGridViewDataErrorEventArgs(e.Exception, 0, 0, DataGridViewDataErrorContexts.Commit)
     TableConnections_DataError(Me.TableConnections, args)
     If args.ThrowException Then
@@ -945,7 +946,7 @@ Public Class FormConnectionManager
       Next
 
       ' Set new name
-      If IsDBNull(table.Item(ColumnName.Index, startCell.RowIndex + rowIndex).Value) Then
+      If GetCellStringValue(table.Item(ColumnName.Index, startCell.RowIndex + rowIndex).Value) Is Nothing Then
         table.Item(ColumnName.Index, startCell.RowIndex + rowIndex).Value = ConnectionConfiguration.GetNewName(dt, "Name", "New")
       End If
     Next

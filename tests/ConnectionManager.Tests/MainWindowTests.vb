@@ -122,6 +122,45 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub LeavingANewRowWithoutANameShowsTheMessageAndTheWindowStays()
+        Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
+            Dim grid As DataGridView = form.TableConnections
+            Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
+            Dim shown As String = Nothing
+            Using New Threading.Timer(Sub()
+                                          Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                                          If box Is Nothing OrElse Not box.IsHandleCreated Then Return
+                                          shown = CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+                                          box.BeginInvoke(New Action(AddressOf box.Close))
+                                      End Sub, Nothing, 200, 200)
+                Try
+                    Click(grid, form.ColumnName.Index, 0)
+                Catch ex As Reflection.TargetInvocationException
+                    ' Mono's message loop hands an error from the grid to Application.OnThreadException.
+                    Application.OnThreadException(ex.InnerException)
+                End Try
+            End Using
+            Assert.Equal("Column 'Name' does not allow nulls.", shown)
+            Assert.False(form.IsDisposed)
+            Assert.Equal(3, form.ConnectionStrings.Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PasteOnTheNewRowAddsTheRowAndNamesItWhereTheTextHasNoName()
+        Dim fileName As String = TempFile("app.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            Dim grid As DataGridView = form.TableConnections
+            Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
+            Clipboard.SetText("False" & vbTab & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=x")
+            form.MenuItemEditPaste.PerformClick()
+            Dim added As DataRow = form.ConnectionStrings.Select("ConnectionString = 'Data Source=x'").Single()
+            Assert.Equal(DataRowState.Added, added.RowState)
+            Assert.Equal({"New1", False}, {added("Name"), added("Enabled")})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HelpFileIsFoundForTheCultureInTheHelpFolderFirst()
         Dim folder As String = IO.Path.GetDirectoryName(TempFile("x", Nothing))
         IO.Directory.CreateDirectory(IO.Path.Combine(folder, "help"))

@@ -28,6 +28,18 @@ Friend Module TestSupport
         Return fileName
     End Function
 
+    ''' <summary>
+    ''' A mouse click on a cell, as the user enters it.
+    ''' </summary>
+    Friend Sub Click(ByVal grid As DataGridView, ByVal column As Integer, ByVal row As Integer)
+        Dim cell As Rectangle = grid.GetCellDisplayRectangle(column, row, False)
+        Dim args As New MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0)
+        For Each name As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {args})
+        Next
+        Pump()
+    End Sub
+
     Friend Sub Pump()
         For i As Integer = 1 To 5
             Application.DoEvents()

@@ -82,18 +82,6 @@ Public Class WizardTests
     End Function
 
     ''' <summary>
-    ''' A mouse click on a cell, as the user enters it.
-    ''' </summary>
-    Private Shared Sub Click(ByVal grid As DataGridView, ByVal column As Integer, ByVal row As Integer)
-        Dim cell As Rectangle = grid.GetCellDisplayRectangle(column, row, False)
-        Dim args As New MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0)
-        For Each name As String In {"OnMouseDown", "OnMouseUp"}
-            GetType(DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {args})
-        Next
-        Pump()
-    End Sub
-
-    ''' <summary>
     ''' The main window on a file with the one row "Main".
     ''' </summary>
     Private Shared Function ShowMainWindow() As FormConnectionManager
