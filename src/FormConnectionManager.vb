@@ -945,8 +945,8 @@ Public Class FormConnectionManager
         cell.Value = data(rowIndex)(colIndex)
       Next
 
-      ' Set new name
-      If GetCellStringValue(table.Item(ColumnName.Index, startCell.RowIndex + rowIndex).Value) Is Nothing Then
+      ' Set new name. The bound row is read: Mono's grid answers Nothing for each cell of its new row.
+      If IsDBNull(CType(table.Rows(startCell.RowIndex + rowIndex).DataBoundItem, DataRowView)("Name")) Then
         table.Item(ColumnName.Index, startCell.RowIndex + rowIndex).Value = ConnectionConfiguration.GetNewName(dt, "Name", "New")
       End If
     Next

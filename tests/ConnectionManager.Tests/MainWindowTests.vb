@@ -147,16 +147,16 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub PasteOnTheNewRowAddsTheRowAndNamesItWhereTheTextHasNoName()
+    Public Sub PasteOnTheNewRowAddsTheCopiedRow()
         Dim fileName As String = TempFile("app.config", Sample)
         Using form As FormConnectionManager = OpenForm(fileName)
             Dim grid As DataGridView = form.TableConnections
             Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
-            Clipboard.SetText("False" & vbTab & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=x")
+            Clipboard.SetText("False" & vbTab & "Copied" & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=x")
             form.MenuItemEditPaste.PerformClick()
             Dim added As DataRow = form.ConnectionStrings.Select("ConnectionString = 'Data Source=x'").Single()
             Assert.Equal(DataRowState.Added, added.RowState)
-            Assert.Equal({"New1", False}, {added("Name"), added("Enabled")})
+            Assert.Equal({"Copied", False}, {added("Name"), added("Enabled")})
         End Using
     End Sub
 

@@ -14,6 +14,8 @@ Friend Module TestSupport
         Dim form As New FormConnectionManager()
         form.FileName = fileName
         form.Show()
+        ' Large enough to show every row whatever size an earlier test left in the settings.
+        form.Size = New Size(800, 600)
         Pump()
         ' Load names the file from the command line once the title is read; set it again here.
         form.FileName = fileName
