@@ -466,10 +466,25 @@ Public Class FormConnectionManager
     If (rowIndex = Me.TableConnections.NewRowIndex) Then
       Dim cm As CurrencyManager = CType(Me.TableConnections.BindingContext(Me.TableConnections.DataSource), CurrencyManager)
       cm.EndCurrentEdit()
+      EndNewRowOfMonoGrid()
     End If
 
     Return True
   End Function
+
+  ''' <summary>
+  ''' Mono's grid keeps a new row that the program committed as its pending new row: it lists the
+  ''' row twice, adds no new row, and a later click or paste on the last row goes into the committed
+  ''' one. Its flag is cleared and the rows are read again. The .NET grid has no such field.
+  ''' </summary>
+  Private Sub EndNewRowOfMonoGrid()
+    Dim pending As Reflection.FieldInfo = GetType(DataGridView).GetField("new_row_editing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+    If pending Is Nothing Then Return
+    pending.SetValue(Me.TableConnections, False)
+    Me.TableConnections.AllowUserToAddRows = False
+    CType(Me.TableConnections.BindingContext(Me.TableConnections.DataSource), CurrencyManager).Refresh()
+    Me.TableConnections.AllowUserToAddRows = True
+  End Sub
 
   ''' <summary>
   '''   Edit the connection values.
@@ -665,6 +680,9 @@ Public Class FormConnectionManager
   ''' </summary>
   Private Sub TableConnections_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TableConnections.SelectionChanged
     UpdateControls()
+    ' Mono leaves the focus in the editing box that Escape took off the grid, and the menu keys
+    ' (Ctrl+C...) would go there.
+    If Not Me.TableConnections.IsCurrentCellInEditMode Then Me.TableConnections.Focus()
   End Sub
 
   ''' <summary>
@@ -819,7 +837,8 @@ Public Class FormConnectionManager
       ' Remove selected lines from list
       For Each dataGridViewRow As DataGridViewRow In Me.TableConnections.SelectedRows
         If (Not dataGridViewRow.IsNewRow) Then
-          Me.TableConnections.Rows.Remove(dataGridViewRow)
+          ' The bound item is deleted: Mono's Rows.Remove takes only the grid row away.
+          CType(dataGridViewRow.DataBoundItem, DataRowView).Delete()
         End If
       Next
       Me.TableConnections.ClearSelection()
@@ -960,6 +979,7 @@ Public Class FormConnectionManager
     If (data.Count = 1) Then
       Try
         currency.EndCurrentEdit()
+        EndNewRowOfMonoGrid()
       Catch ex As DataException
         ' Error message.
         MsgBox(ex.Message, MsgBoxStyle.Critical, InitialText)

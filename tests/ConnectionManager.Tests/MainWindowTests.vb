@@ -157,6 +157,35 @@ Public Class MainWindowTests
             Dim added As DataRow = form.ConnectionStrings.Select("ConnectionString = 'Data Source=x'").Single()
             Assert.Equal(DataRowState.Added, added.RowState)
             Assert.Equal({"Copied", False}, {added("Name"), added("Enabled")})
+
+            ' Cut takes the row out of the table; pasted on the next new row it comes back, and the
+            ' row pasted before stays.
+            grid.ClearSelection()
+            grid.Rows(1).Selected = True
+            form.MenuItemEditCut.PerformClick()
+            Assert.Equal(DataRowState.Deleted, form.ConnectionStrings.Rows(1).RowState)
+            Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
+            form.MenuItemEditPaste.PerformClick()
+            Assert.Equal({"Copied", "Orders"}, form.ConnectionStrings.Select("", "", DataViewRowState.Added).Select(Function(r) CStr(r("Name"))).ToArray())
+            Assert.Equal(form.ConnectionStrings.DefaultView.Count + 1, grid.Rows.Count)
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Main", "Orders"}, Names(fileName, "connectionStrings"))
+            Assert.Equal({"Old", "Copied"}, Names(fileName, "disabledConnectionStrings"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectingARowAfterAnEditWasCancelledGivesTheGridTheKeys()
+        Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
+            Dim grid As DataGridView = form.TableConnections
+            form.Activate()
+            grid.CurrentCell = grid(form.ColumnName.Index, 1)
+            grid.BeginEdit(True)
+            Pump()
+            grid.CancelEdit()
+            grid.Rows(0).Selected = True
+            Pump()
+            Assert.True(grid.Focused)
         End Using
     End Sub
 
