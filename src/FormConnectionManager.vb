@@ -477,12 +477,14 @@ Public Class FormConnectionManager
   ''' row twice, adds no new row, and a later click or paste on the last row goes into the committed
   ''' one. Its flag is cleared and the rows are read again. The .NET grid has no such field.
   ''' </summary>
-  Private Sub EndNewRowOfMonoGrid()
-    Dim pending As Reflection.FieldInfo = GetType(DataGridView).GetField("new_row_editing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-    If pending Is Nothing Then Return
-    pending.SetValue(Me.TableConnections, False)
+  ''' <param name="cancel">Drops the pending row first, while the grid has no new row to react.</param>
+  Private Sub EndNewRowOfMonoGrid(Optional ByVal cancel As Boolean = False)
+    If MonoNewRowEditing Is Nothing Then Return
+    MonoNewRowEditing.SetValue(Me.TableConnections, False)
     Me.TableConnections.AllowUserToAddRows = False
-    CType(Me.TableConnections.BindingContext(Me.TableConnections.DataSource), CurrencyManager).Refresh()
+    Dim cm As CurrencyManager = CType(Me.TableConnections.BindingContext(Me.TableConnections.DataSource), CurrencyManager)
+    If cancel Then cm.CancelCurrentEdit()
+    cm.Refresh()
     Me.TableConnections.AllowUserToAddRows = True
   End Sub
 
@@ -656,6 +658,21 @@ Public Class FormConnectionManager
       Console.WriteLine(e.Exception)
       Application.Exit()
     End If
+  End Sub
+
+  ''' <summary>
+  ''' Drops an empty new row when another row is clicked, as the .NET grid does. Mono's grid cancels
+  ''' it and starts another new row, which the click then fails to commit: the null Name message,
+  ''' or the wizard again on its provider column.
+  ''' </summary>
+  Private Sub TableConnections_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TableConnections.MouseDown
+    Dim current As DataGridViewRow = Me.TableConnections.CurrentRow
+    Dim target As Integer = Me.TableConnections.HitTest(e.X, e.Y).RowIndex
+    If MonoNewRowEditing Is Nothing OrElse current Is Nothing OrElse target < 0 OrElse target = current.Index OrElse Me.TableConnections.IsCurrentCellInEditMode Then Return
+    Dim rowView As DataRowView = TryCast(current.DataBoundItem, DataRowView)
+    If rowView Is Nothing OrElse Not rowView.IsNew Then Return
+    If Not (IsDBNull(rowView("Name")) AndAlso IsDBNull(rowView("ProviderName")) AndAlso IsDBNull(rowView("ConnectionString")) AndAlso Not CBool(rowView("Enabled"))) Then Return
+    EndNewRowOfMonoGrid(True)
   End Sub
 
   Private Sub TableConnections_CellValidated(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.CellValidated
@@ -1111,5 +1128,7 @@ Public Class FormConnectionManager
   ''' When user enters a value for cell from Clipboard connection wizard is skipped
   ''' </summary>
   Private DoNotShowConnectionWizard As Boolean = False
+  ''' <summary>The pending new row flag of Mono's grid; Nothing on .NET.</summary>
+  Private Shared ReadOnly MonoNewRowEditing As Reflection.FieldInfo = GetType(DataGridView).GetField("new_row_editing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
 #End Region
 End Class

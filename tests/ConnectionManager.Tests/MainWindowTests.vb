@@ -125,7 +125,6 @@ Public Class MainWindowTests
     Public Sub LeavingANewRowWithoutANameShowsTheMessageAndTheWindowStays()
         Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
             Dim grid As DataGridView = form.TableConnections
-            Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
             Dim shown As String = Nothing
             Using New Threading.Timer(Sub()
                                           Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
@@ -133,6 +132,15 @@ Public Class MainWindowTests
                                           shown = CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
                                           box.BeginInvoke(New Action(AddressOf box.Close))
                                       End Sub, Nothing, 200, 200)
+                ' An empty new row is dropped without a word.
+                Click(grid, form.ColumnName.Index, grid.NewRowIndex)
+                Click(grid, form.ColumnName.Index, 0)
+                Assert.Null(shown)
+                Assert.Equal(form.ConnectionStrings.DefaultView.Count + 1, grid.Rows.Count)
+
+                Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
+                grid.CurrentCell.Value = True
+                grid.NotifyCurrentCellDirty(True)
                 Try
                     Click(grid, form.ColumnName.Index, 0)
                 Catch ex As Reflection.TargetInvocationException
