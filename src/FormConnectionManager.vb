@@ -482,6 +482,9 @@ Public Class FormConnectionManager
     If MonoNewRowEditing Is Nothing Then Return
     MonoNewRowEditing.SetValue(Me.TableConnections, False)
     Me.TableConnections.AllowUserToAddRows = False
+    ' A check box clicked before a paste leaves its cell in edit mode with the clicked value, which
+    ' would be written over the pasted one when the cell is left.
+    Me.TableConnections.CancelEdit()
     Dim cm As CurrencyManager = CType(Me.TableConnections.BindingContext(Me.TableConnections.DataSource), CurrencyManager)
     If cancel Then cm.CancelCurrentEdit()
     cm.Refresh()

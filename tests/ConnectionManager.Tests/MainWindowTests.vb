@@ -139,8 +139,6 @@ Public Class MainWindowTests
                 Assert.Equal(form.ConnectionStrings.DefaultView.Count + 1, grid.Rows.Count)
 
                 Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
-                grid.CurrentCell.Value = True
-                grid.NotifyCurrentCellDirty(True)
                 Try
                     Click(grid, form.ColumnName.Index, 0)
                 Catch ex As Reflection.TargetInvocationException

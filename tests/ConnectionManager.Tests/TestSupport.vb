@@ -36,7 +36,7 @@ Friend Module TestSupport
     Friend Sub Click(ByVal grid As DataGridView, ByVal column As Integer, ByVal row As Integer)
         Dim cell As Rectangle = grid.GetCellDisplayRectangle(column, row, False)
         Dim args As New MouseEventArgs(MouseButtons.Left, 1, cell.X + 5, cell.Y + 5, 0)
-        For Each name As String In {"OnMouseDown", "OnMouseUp"}
+        For Each name As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
             GetType(DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {args})
         Next
         Pump()
