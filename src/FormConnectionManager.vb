@@ -421,6 +421,7 @@ Public Class FormConnectionManager
       Dim cm As CurrencyManager = CType(Me.TableConnections.BindingContext(Me.TableConnections.DataSource), CurrencyManager)
       ' Ends any pending grid edit so the row being typed is written. Any exception here is
       ' ignored and the save still runs.
+      Me.TableConnections.EndEdit()
       cm.EndCurrentEdit()
     Catch ex As Exception
     End Try
@@ -708,9 +709,10 @@ Public Class FormConnectionManager
   ''' <summary>
   ''' Commits a check box change at once.
   ''' </summary>
-  Private Sub TableConnections_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TableConnections.CurrentCellDirtyStateChanged
+  Private Sub TableConnections_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TableConnections.CurrentCellDirtyStateChanged, TableConnections.CellContentClick
     Dim grid As DataGridView = CType(sender, DataGridView)
-    If grid.IsCurrentCellDirty Then
+    ' Mono's grid has no dirty state: there a click or Space on the check box of a data row commits.
+    If grid.IsCurrentCellDirty OrElse (MonoNewRowEditing IsNot Nothing AndAlso TypeOf e Is DataGridViewCellEventArgs AndAlso Not grid.CurrentRow.IsNewRow) Then
       If TypeOf (grid.Columns(grid.CurrentCell.ColumnIndex)) Is DataGridViewCheckBoxColumn Then
         ' A check box change is otherwise committed only when the cell is left. Committing it and
         ' ending the row edit at once lets GetChanges see it, so the save prompt and Save include

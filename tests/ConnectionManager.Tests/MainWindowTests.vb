@@ -65,13 +65,20 @@ Public Class MainWindowTests
         Using form As FormConnectionManager = OpenForm(fileName)
             Dim saved As Func(Of String()) = Function() Names(fileName, "connectionStrings").Concat(If(Names(fileName, "disabledConnectionStrings"), {})).OrderBy(Function(n) n).ToArray()
             Dim listed As Func(Of String()) = Function() form.TableConnections.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(form.ColumnName.Index).Value)).OrderBy(Function(n) n).ToArray()
-            form.ConnectionStrings.Select("Name = 'Main'")(0)("Name") = "Shop"
+            Dim grid As DataGridView = form.TableConnections
+            Dim rowOf As Func(Of String, Integer) = Function(name) grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) name.Equals(r.Cells(form.ColumnName.Index).Value)).Index
+            ' Save ends an edit still open in the grid.
+            grid.CurrentCell = grid.Rows(rowOf("Main")).Cells(form.ColumnName.Index)
+            grid.BeginEdit(True)
+            grid.EditingControl.Text = "Shop"
             form.MenuItemFileSave.PerformClick()
             Assert.Equal({"Old"}, Names(fileName, "disabledConnectionStrings"))
             Assert.Equal({"Old", "Orders", "Shop"}, saved())
             Assert.Equal(saved(), listed())
 
-            form.ConnectionStrings.Select("Name = 'Old'")(0)("Enabled") = True
+            ' A click on a check box is in the table at once, so the save prompt sees it.
+            Click(grid, form.ColumnEnable.Index, rowOf("Old"))
+            Assert.NotNull(form.ConnectionStrings.GetChanges())
             form.MenuItemFileSave.PerformClick()
             Assert.Equal({"Shop", "Orders", "Old"}, Names(fileName, "connectionStrings"))
             Assert.Null(Names(fileName, "disabledConnectionStrings"))
