@@ -633,6 +633,25 @@ Public Class FormConnectionManager
   ''' </summary>
   Private Sub TableConnections_CellEndEdit(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.CellEndEdit
     UpdateControls()
+    ' Mono's grid commits its new row when one of its cells is left by Tab or Enter, outside any
+    ' handler. The commit is made here first; a row it refuses gets the DataError message, stays
+    ' while the grid ends the key with its row indexes, and is dropped then. A click commits the
+    ' row again within the message loop, which shows the message.
+    If MonoNewRowEditing Is Nothing OrElse Not Me.TableConnections.Rows(e.RowIndex).IsNewRow Then Return
+    Dim rowView As DataRowView = CType(Me.TableConnections.Rows(e.RowIndex).DataBoundItem, DataRowView)
+    Try
+      rowView.EndEdit()
+    Catch ex As DataException
+      If Control.MouseButtons <> MouseButtons.None Then Return
+      TableConnections_DataError(Me.TableConnections, New DataGridViewDataErrorEventArgs(ex, e.ColumnIndex, e.RowIndex, DataGridViewDataErrorContexts.Commit))
+      Me.TableConnections.AllowUserToAddRows = False
+      Me.DoNotShowConnectionWizard = True
+      BeginInvoke(New Action(Sub()
+                               Me.DoNotShowConnectionWizard = False
+                               rowView.CancelEdit()
+                               EndNewRowOfMonoGrid()
+                             End Sub))
+    End Try
   End Sub
 
   ''' <summary>

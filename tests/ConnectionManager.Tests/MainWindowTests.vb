@@ -145,6 +145,17 @@ Public Class MainWindowTests
                 Assert.Null(shown)
                 Assert.Equal(form.ConnectionStrings.DefaultView.Count + 1, grid.Rows.Count)
 
+                ' A name alone, then Enter: the message, and the row is dropped.
+                Click(grid, form.ColumnName.Index, grid.NewRowIndex)
+                grid.BeginEdit(True)
+                grid.EditingControl.Text = "Typed"
+                GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {Keys.Enter})
+                Pump()
+                Assert.Equal("Column 'ProviderName' does not allow nulls.", shown)
+                Assert.Equal(3, form.ConnectionStrings.Rows.Count)
+                Assert.Equal(4, grid.Rows.Count)
+                shown = Nothing
+
                 Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
                 Try
                     Click(grid, form.ColumnName.Index, 0)
