@@ -374,7 +374,9 @@ Public Class FormConnectionManager
     End If
 
     ' Mono's grid moves onto its new row while the reloaded table fills up and adds an item there,
-    ' which hides a loaded row; the new row is left out until the table is loaded.
+    ' which hides a loaded row; the new row is left out until the table is loaded. A new row that
+    ' Mono's grid still holds open would hide one too.
+    If MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections)) Then EndNewRowOfMonoGrid(True)
     Me.TableConnections.AllowUserToAddRows = False
     ConnectionConfiguration.OpenConfiguration(FileName, Me.ConnectionStrings, Me.ProtectionProviderName)
     Me.TableConnections.AllowUserToAddRows = True
@@ -429,6 +431,7 @@ Public Class FormConnectionManager
     ' Index 3 saves with the provider name read when the file was opened.
     Dim providerName As String = GetProtectionProviderName(Me.ToolStripComboBoxProtection.SelectedIndex, Me.ProtectionProviderNameAtOpen)
     ' The save reloads the table (see OpenFile).
+    If MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections)) Then EndNewRowOfMonoGrid(True)
     Me.TableConnections.AllowUserToAddRows = False
     ConnectionConfiguration.SaveConfiguration(Me.FileName, Me.ConnectionStrings, providerName)
     Me.TableConnections.AllowUserToAddRows = True
@@ -670,8 +673,8 @@ Public Class FormConnectionManager
   End Sub
 
   ''' <summary>
-  ''' Shows an error that Mono's grid lets through as its DataError would; any other error ends
-  ''' the program.
+  ''' Shows an error that Mono's grid lets through as its DataError would, and drops the new row
+  ''' that the grid failed to commit; any other error ends the program.
   ''' </summary>
   Private Sub Application_ThreadException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
     If Me.IsDisposed Then Return
@@ -680,18 +683,20 @@ Public Class FormConnectionManager
     If args.ThrowException Then
       Console.WriteLine(e.Exception)
       Application.Exit()
+    Else
+      EndNewRowOfMonoGrid(True)
     End If
   End Sub
 
   ''' <summary>
-  ''' Drops an empty new row when another row is clicked, as the .NET grid does. Mono's grid cancels
-  ''' it and starts another new row, which the click then fails to commit: the null Name message,
-  ''' or the wizard again on its provider column.
+  ''' Drops an empty new row when another row or another of its cells is clicked, as the .NET grid
+  ''' drops it when left. Mono's grid cancels it and starts another new row, which the click then
+  ''' fails to commit: the null Name message, or the wizard again on its provider column.
   ''' </summary>
   Private Sub TableConnections_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TableConnections.MouseDown
     Dim current As DataGridViewRow = Me.TableConnections.CurrentRow
     Dim target As Integer = Me.TableConnections.HitTest(e.X, e.Y).RowIndex
-    If MonoNewRowEditing Is Nothing OrElse current Is Nothing OrElse target < 0 OrElse target = current.Index OrElse Me.TableConnections.IsCurrentCellInEditMode Then Return
+    If MonoNewRowEditing Is Nothing OrElse current Is Nothing OrElse target < 0 OrElse Me.TableConnections.IsCurrentCellInEditMode Then Return
     Dim rowView As DataRowView = TryCast(current.DataBoundItem, DataRowView)
     If rowView Is Nothing OrElse Not rowView.IsNew Then Return
     If Not (IsDBNull(rowView("Name")) AndAlso IsDBNull(rowView("ProviderName")) AndAlso IsDBNull(rowView("ConnectionString")) AndAlso Not CBool(rowView("Enabled"))) Then Return

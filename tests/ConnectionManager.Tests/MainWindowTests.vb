@@ -84,6 +84,8 @@ Public Class MainWindowTests
             Assert.Null(Names(fileName, "disabledConnectionStrings"))
             Assert.Equal(saved(), listed())
 
+            ' Reopen while the grid stands on its new row.
+            grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells(form.ColumnName.Index)
             form.MenuItemFileReopen.PerformClick()
             Assert.Equal(saved(), listed())
         End Using
@@ -156,7 +158,9 @@ Public Class MainWindowTests
                 Assert.Equal(4, grid.Rows.Count)
                 shown = Nothing
 
+                Click(grid, form.ColumnName.Index, grid.NewRowIndex)
                 Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
+                Assert.True(CBool(grid.CurrentCell.EditedFormattedValue))
                 Try
                     Click(grid, form.ColumnName.Index, 0)
                 Catch ex As Reflection.TargetInvocationException
@@ -167,6 +171,7 @@ Public Class MainWindowTests
             Assert.Equal("Column 'Name' does not allow nulls.", shown)
             Assert.False(form.IsDisposed)
             Assert.Equal(3, form.ConnectionStrings.Rows.Count)
+            Assert.Equal(4, form.TableConnections.Rows.Count)
         End Using
     End Sub
 
