@@ -237,6 +237,8 @@ Public Class FormCreateSqlServerCeDatabase
         ' name against the process directory instead of InitialDirectory. For example, "test" with
         ' InitialDirectory "C:\Data" becomes "C:\Data\test.sdf".
         Me.FileName = GetFullFileName(Me.FileName, Me.InitialDirectory)
+        ' The box shows the resolved name too: Mono's Close validates every box and so writes it back.
+        TextBoxFileName.Text = Me.FileName
 
         If Not CheckOverwriteFile() Then
             TextBoxFileName.Focus()

@@ -54,7 +54,8 @@ Public Class SqlCeTests
 
     <Fact>
     Public Sub CreateDatabaseOnTheWizardPageConnectsWithItsPassword()
-        Dim fileName As String = TempFile("created.sdf", Nothing)
+        ' A name without extension: the dialog adds ".sdf", and the page takes that name.
+        Dim fileName As String = TempFile("created", Nothing)
         Using wizard As New FormConnect()
             wizard.ConnectionData.Connection.SetConnectionString(CeProvider, "Data Source=" & fileName)
             wizard.Show()
@@ -73,10 +74,10 @@ Public Class SqlCeTests
                                       End Sub, Nothing, 200, 200)
                 CType(wizard.PanelPages.Controls(1), PageConnectDB).ButtonCreateDatabase.PerformClick()
             End Using
-            Assert.True(IO.File.Exists(fileName))
+            Assert.True(IO.File.Exists(fileName & ".sdf"))
             Assert.True(wizard.ButtonOK.Enabled)
             wizard.ButtonOK.PerformClick()
-            Assert.Equal("Data Source=" & fileName & ";Password=Pw123", wizard.ConnectionData.Connection.DatabaseConnectionString)
+            Assert.Equal("Data Source=" & fileName & ".sdf;Password=Pw123", wizard.ConnectionData.Connection.DatabaseConnectionString)
         End Using
     End Sub
 End Class
