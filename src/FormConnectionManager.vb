@@ -158,6 +158,7 @@ Public Class FormConnectionManager
 
     ' Set data grid
     Me.TableConnections.DataSource = Me.ConnectionStrings
+    AddHandler CType(Me.TableConnections.BindingContext(Me.ConnectionStrings), CurrencyManager).CurrentChanged, AddressOf ConnectionStrings_CurrentChanged
 
     For Each column As DataGridViewColumn In TableConnections.Columns
       ' Widths are fitted to content once data is bound. The change column is then reset to 25,
@@ -590,9 +591,15 @@ Public Class FormConnectionManager
 
     ' Mono enters its unbound placeholder first and then adds the new item, entering it again;
     ' the wizard waits for that row. Mono adds the item cleanly only when the current cell
-    ' stands on a data row, so the cell goes to the row above first.
+    ' stands on a data row, so the cell goes to the row above first. An empty grid has no row
+    ' above: no cell is current while the item is added, and ConnectionStrings_CurrentChanged enters it.
+    ' The grid adds no item before it is bound.
     If Me.TableConnections.Rows(e.RowIndex).DataBoundItem Is Nothing Then
       If e.RowIndex > 0 Then Me.TableConnections.CurrentCell = Me.TableConnections.Rows(e.RowIndex - 1).Cells(e.ColumnIndex)
+      If e.RowIndex = 0 AndAlso Me.TableConnections.DataSource IsNot Nothing Then
+        Me.MonoNewRowColumn = e.ColumnIndex
+        Me.TableConnections.CurrentCell = Nothing
+      End If
       Return
     End If
     Select Case (e.ColumnIndex)
@@ -606,6 +613,17 @@ Public Class FormConnectionManager
         End If
         Exit Select
     End Select
+  End Sub
+
+  ''' <summary>
+  ''' Enters the clicked column of the new row of an empty grid once Mono's grid has added its item,
+  ''' before the grid moves to the item's first cell (see TableConnections_CellEnter).
+  ''' </summary>
+  Private Sub ConnectionStrings_CurrentChanged(ByVal sender As Object, ByVal e As EventArgs)
+    If Me.MonoNewRowColumn < 0 OrElse Me.TableConnections.Rows.Count = 0 Then Return
+    Dim column As Integer = Me.MonoNewRowColumn
+    Me.MonoNewRowColumn = -1
+    Me.TableConnections.CurrentCell = Me.TableConnections(column, 0)
   End Sub
 
   ''' <summary>
@@ -933,6 +951,11 @@ Public Class FormConnectionManager
       End If
     Else
       Me.TableConnections.SelectAll()
+      ' The .NET grid selects every row here; Mono's selects the cells only, which Copy would take
+      ' as a cell selection.
+      For Each row As DataGridViewRow In Me.TableConnections.Rows
+        row.Selected = True
+      Next
     End If
   End Sub
 
@@ -1000,7 +1023,8 @@ Public Class FormConnectionManager
       ' Table.Rows.Count - 1 is the new-row placeholder. In a multi-row paste, AddNew turns it
       ' into a real row before its cells are written. A single-row paste writes into the current
       ' row, which EndCurrentEdit below commits.
-      If (startCell.RowIndex + rowIndex = table.Rows.Count - 1 AndAlso data.Count > 1) Then
+      ' Mono's grid holds no placeholder while its new row is pending: that row takes the data.
+      If (startCell.RowIndex + rowIndex = table.Rows.Count - 1 AndAlso data.Count > 1 AndAlso Not (MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(table)))) Then
         ' Add a new row
         currency.AddNew()
       End If
@@ -1013,6 +1037,14 @@ Public Class FormConnectionManager
       ' Set new name. The bound row is read: Mono's grid answers Nothing for each cell of its new row.
       If IsDBNull(CType(table.Rows(startCell.RowIndex + rowIndex).DataBoundItem, DataRowView)("Name")) Then
         table.Item(ColumnName.Index, startCell.RowIndex + rowIndex).Value = ConnectionConfiguration.GetNewName(dt, "Name", "New")
+      End If
+      ' Mono's grid lists a row twice once the next AddNew commits it, so each row is committed and
+      ' the rows are read again, as after a one-row paste; the start cell is then a new object.
+      If (MonoNewRowEditing IsNot Nothing AndAlso data.Count > 1) Then
+        Dim startAddress As New Point(startCell.ColumnIndex, startCell.RowIndex)
+        currency.EndCurrentEdit()
+        EndNewRowOfMonoGrid()
+        startCell = table.Item(startAddress.X, startAddress.Y)
       End If
     Next
 
@@ -1158,6 +1190,8 @@ Public Class FormConnectionManager
   ''' </summary>
   Private DoNotShowConnectionWizard As Boolean = False
   ''' <summary>The pending new row flag of Mono's grid; Nothing on .NET.</summary>
+  ''' <summary>The column entered on the new row of an empty grid, until Mono's grid adds the row; -1 otherwise.</summary>
+  Private MonoNewRowColumn As Integer = -1
   Private Shared ReadOnly MonoNewRowEditing As Reflection.FieldInfo = GetType(DataGridView).GetField("new_row_editing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
 #End Region
 End Class
