@@ -204,6 +204,29 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub SelectAllCopiesTheRowsAndPastingThemAfterNewAddsEachOne()
+        Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
+            Dim grid As DataGridView = form.TableConnections
+            form.MenuItemSelectAll.PerformClick()
+            form.MenuItemEditCopy.PerformClick()
+            Assert.Equal({"True" & vbTab & "Main" & vbTab & "MySql.Data.MySqlClient" & vbTab & "Server=db;Database=shop;Uid=u;Pwd=p",
+                          "True" & vbTab & "Orders" & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=srv;Initial Catalog=Orders;Integrated Security=SSPI",
+                          "False" & vbTab & "Old" & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=old;Initial Catalog=Old;Integrated Security=SSPI"},
+                         Clipboard.GetText().Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+
+            ' The empty grid's new row takes the pasted rows, and each one is saved.
+            form.MenuItemFileNew.PerformClick()
+            Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
+            form.MenuItemEditPaste.PerformClick()
+            Assert.Equal(form.ConnectionStrings.Rows.Count + 1, grid.Rows.Count)
+            form.FileName = TempFile("saved.config", Nothing)
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Main", "Orders"}, Names(form.FileName, "connectionStrings"))
+            Assert.Equal({"Old"}, Names(form.FileName, "disabledConnectionStrings"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SelectingARowAfterAnEditWasCancelledGivesTheGridTheKeys()
         Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
             Dim grid As DataGridView = form.TableConnections

@@ -136,5 +136,13 @@ Public Class WizardTests
             Dim row As DataRow = form.ConnectionStrings.Rows(1)
             Assert.Equal({"New1", "MySql.Data.MySqlClient", True}, {row("Name"), row("ProviderName"), row("Enabled")})
         End Using
+
+        ' The new row of a file without connection strings has no row above it.
+        Using form As FormConnectionManager = OpenForm(TempFile("app.config", "<configuration />"))
+            Using OnWizards(FinishWithMySql)
+                Click(form.TableConnections, form.ColumnProviderName.Index, form.TableConnections.NewRowIndex)
+            End Using
+            Assert.Equal("New1", form.ConnectionStrings.Rows.Cast(Of DataRow)().Single()("Name"))
+        End Using
     End Sub
 End Class
