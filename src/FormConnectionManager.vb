@@ -721,6 +721,18 @@ Public Class FormConnectionManager
     EndNewRowOfMonoGrid(True)
   End Sub
 
+  ''' <summary>
+  ''' Drops the new row on Escape, as the .NET grid does. Mono's grid cancels the row, then adds
+  ''' another item, which commits the cancelled one: the null Name error ends the program.
+  ''' </summary>
+  Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+    If keyData = Keys.Escape AndAlso Me.TableConnections.ContainsFocus AndAlso MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections)) Then
+      EndNewRowOfMonoGrid(True)
+      Return True
+    End If
+    Return MyBase.ProcessCmdKey(msg, keyData)
+  End Function
+
   Private Sub TableConnections_CellValidated(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.CellValidated
     Dim grid As DataGridView = CType(sender, DataGridView)
     Dim cell As DataGridViewCell = grid.Rows(e.RowIndex).Cells(e.ColumnIndex)

@@ -176,6 +176,21 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub EscapeDropsTheNewRowAndTheWindowStays()
+        Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
+            Dim grid As DataGridView = form.TableConnections
+            form.Activate()
+            Click(grid, form.ColumnName.Index, grid.NewRowIndex)
+            grid.BeginEdit(True)
+            grid.EditingControl.Text = "Typed"
+            grid.EditingControl.PreProcessMessage(Message.Create(grid.EditingControl.Handle, &H100, New IntPtr(Keys.Escape), IntPtr.Zero))
+            Pump()
+            Assert.Null(form.ConnectionStrings.GetChanges())
+            Assert.Equal(4, grid.Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PasteOnTheNewRowAddsTheCopiedRow()
         Dim fileName As String = TempFile("app.config", Sample)
         Using form As FormConnectionManager = OpenForm(fileName)
