@@ -592,8 +592,8 @@ Public Class FormConnectionManager
     ' Mono enters its unbound placeholder first and then adds the new item, entering it again;
     ' the wizard waits for that row. Mono adds the item cleanly only when the current cell
     ' stands on a data row, so the cell goes to the row above first. An empty grid has no row
-    ' above: no cell is current while the item is added, and ConnectionStrings_CurrentChanged enters it.
-    ' The grid adds no item before it is bound.
+    ' above: no cell is current while the item is added, and ConnectionStrings_CurrentChanged
+    ' enters it then. The grid adds no item before it is bound.
     If Me.TableConnections.Rows(e.RowIndex).DataBoundItem Is Nothing Then
       If e.RowIndex > 0 Then Me.TableConnections.CurrentCell = Me.TableConnections.Rows(e.RowIndex - 1).Cells(e.ColumnIndex)
       If e.RowIndex = 0 AndAlso Me.TableConnections.DataSource IsNot Nothing Then
@@ -722,8 +722,8 @@ Public Class FormConnectionManager
   End Sub
 
   ''' <summary>
-  ''' Drops the new row on Escape, as the .NET grid does. Mono's grid cancels the row, then adds
-  ''' another item, which commits the cancelled one: the null Name error ends the program.
+  ''' Drops the new row on Escape. Mono's grid cancels the row and then adds another item, which
+  ''' commits the cancelled one: the null Name error would end the program.
   ''' </summary>
   Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
     If keyData = Keys.Escape AndAlso Me.TableConnections.ContainsFocus AndAlso MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections)) Then
@@ -1201,9 +1201,9 @@ Public Class FormConnectionManager
   ''' When user enters a value for cell from Clipboard connection wizard is skipped
   ''' </summary>
   Private DoNotShowConnectionWizard As Boolean = False
-  ''' <summary>The pending new row flag of Mono's grid; Nothing on .NET.</summary>
-  ''' <summary>The column entered on the new row of an empty grid, until Mono's grid adds the row; -1 otherwise.</summary>
+  ''' <summary>The column entered on the new row of an empty grid until Mono's grid adds its item; -1 otherwise.</summary>
   Private MonoNewRowColumn As Integer = -1
+  ''' <summary>The pending new row flag of Mono's grid; Nothing on .NET.</summary>
   Private Shared ReadOnly MonoNewRowEditing As Reflection.FieldInfo = GetType(DataGridView).GetField("new_row_editing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
 #End Region
 End Class
