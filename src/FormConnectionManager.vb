@@ -377,7 +377,7 @@ Public Class FormConnectionManager
     ' Mono's grid moves onto its new row while the reloaded table fills up and adds an item there,
     ' which hides a loaded row; the new row is left out until the table is loaded. A new row that
     ' Mono's grid still holds open would hide one too.
-    If MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections)) Then EndNewRowOfMonoGrid(True)
+    If MonoNewRowPending Then EndNewRowOfMonoGrid(True)
     Me.TableConnections.AllowUserToAddRows = False
     ConnectionConfiguration.OpenConfiguration(FileName, Me.ConnectionStrings, Me.ProtectionProviderName)
     Me.TableConnections.AllowUserToAddRows = True
@@ -432,7 +432,7 @@ Public Class FormConnectionManager
     ' Index 3 saves with the provider name read when the file was opened.
     Dim providerName As String = GetProtectionProviderName(Me.ToolStripComboBoxProtection.SelectedIndex, Me.ProtectionProviderNameAtOpen)
     ' The save reloads the table (see OpenFile).
-    If MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections)) Then EndNewRowOfMonoGrid(True)
+    If MonoNewRowPending Then EndNewRowOfMonoGrid(True)
     Me.TableConnections.AllowUserToAddRows = False
     ConnectionConfiguration.SaveConfiguration(Me.FileName, Me.ConnectionStrings, providerName)
     Me.TableConnections.AllowUserToAddRows = True
@@ -726,7 +726,7 @@ Public Class FormConnectionManager
   ''' commits the cancelled one: the null Name error would end the program.
   ''' </summary>
   Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
-    If keyData = Keys.Escape AndAlso Me.TableConnections.ContainsFocus AndAlso MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections)) Then
+    If keyData = Keys.Escape AndAlso Me.TableConnections.ContainsFocus AndAlso MonoNewRowPending Then
       EndNewRowOfMonoGrid(True)
       Return True
     End If
@@ -1036,7 +1036,7 @@ Public Class FormConnectionManager
       ' into a real row before its cells are written. A single-row paste writes into the current
       ' row, which EndCurrentEdit below commits.
       ' Mono's grid holds no placeholder while its new row is pending: that row takes the data.
-      If (startCell.RowIndex + rowIndex = table.Rows.Count - 1 AndAlso data.Count > 1 AndAlso Not (MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(table)))) Then
+      If (startCell.RowIndex + rowIndex = table.Rows.Count - 1 AndAlso data.Count > 1 AndAlso Not MonoNewRowPending) Then
         ' Add a new row
         currency.AddNew()
       End If
@@ -1205,5 +1205,11 @@ Public Class FormConnectionManager
   Private MonoNewRowColumn As Integer = -1
   ''' <summary>The pending new row flag of Mono's grid; Nothing on .NET.</summary>
   Private Shared ReadOnly MonoNewRowEditing As Reflection.FieldInfo = GetType(DataGridView).GetField("new_row_editing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+  ''' <summary>True while Mono's grid holds a pending new row.</summary>
+  Private ReadOnly Property MonoNewRowPending As Boolean
+    Get
+      Return MonoNewRowEditing IsNot Nothing AndAlso CBool(MonoNewRowEditing.GetValue(Me.TableConnections))
+    End Get
+  End Property
 #End Region
 End Class
