@@ -376,8 +376,10 @@ Public Class FormConnectionManager
 
     ' Mono's grid moves onto its new row while the reloaded table fills up and adds an item there,
     ' which hides a loaded row; the new row is left out until the table is loaded. A new row that
-    ' Mono's grid still holds open would hide one too.
+    ' Mono's grid still holds open would hide one too, and so would a cell left in edit mode (a
+    ' clicked check box), which Mono's grid keeps over the reload.
     If MonoNewRowPending Then EndNewRowOfMonoGrid(True)
+    Me.TableConnections.EndEdit()
     Me.TableConnections.AllowUserToAddRows = False
     ConnectionConfiguration.OpenConfiguration(FileName, Me.ConnectionStrings, Me.ProtectionProviderName)
     Me.TableConnections.AllowUserToAddRows = True
@@ -789,6 +791,8 @@ Public Class FormConnectionManager
       Return
     End If
 
+    ' A cell left in edit mode would stay over the cleared table in Mono's grid (see OpenFile).
+    Me.TableConnections.EndEdit()
     Me.ConnectionStrings.Clear()
     ' AcceptChanges after Clear leaves no pending deletions, so the next ConfirmFileClose does not
     ' ask to save the emptied table.
@@ -1043,7 +1047,12 @@ Public Class FormConnectionManager
 
       For colIndex As Integer = 0 To data(rowIndex).Count - 1
         Dim cell As DataGridViewCell = table.Item(startCell.ColumnIndex + colIndex, startCell.RowIndex + rowIndex)
-        cell.Value = data(rowIndex)(colIndex)
+        Try
+          cell.Value = data(rowIndex)(colIndex)
+        Catch ex As ArgumentException
+          ' A value that the bound column cannot take goes to DataError, as in the .NET grid; Mono's throws it.
+          TableConnections_DataError(table, New DataGridViewDataErrorEventArgs(ex, cell.ColumnIndex, cell.RowIndex, DataGridViewDataErrorContexts.Commit))
+        End Try
       Next
 
       ' Set new name. The bound row is read: Mono's grid answers Nothing for each cell of its new row.

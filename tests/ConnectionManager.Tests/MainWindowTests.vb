@@ -191,6 +191,27 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub AClickedEnabledBoxLeavesTheGridWholeForReopenAndNew()
+        Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
+            Dim grid As DataGridView = form.TableConnections
+            Click(grid, form.ColumnEnable.Index, 0)
+            form.MenuItemFileReopen.PerformClick()
+            Assert.Equal({"Main", "Orders", "Old", Nothing}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(form.ColumnName.Index).Value).ToArray())
+
+            Click(grid, form.ColumnEnable.Index, 0)
+            ' File|New asks to save the click: No.
+            Using New Threading.Timer(Sub()
+                                          Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                                          If box IsNot Nothing AndAlso box.IsHandleCreated Then box.BeginInvoke(Sub() box.Controls.OfType(Of Button)().First(Function(b) b.Text = "No").PerformClick())
+                                      End Sub, Nothing, 200, 200)
+                form.MenuItemFileNew.PerformClick()
+            End Using
+            Click(grid, form.ColumnName.Index, grid.NewRowIndex)
+            Assert.Equal(0, grid.CurrentCell.RowIndex)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PasteOnTheNewRowAddsTheCopiedRow()
         Dim fileName As String = TempFile("app.config", Sample)
         Using form As FormConnectionManager = OpenForm(fileName)
@@ -215,6 +236,21 @@ Public Class MainWindowTests
             form.MenuItemFileSave.PerformClick()
             Assert.Equal({"Main", "Orders"}, Names(fileName, "connectionStrings"))
             Assert.Equal({"Old", "Copied"}, Names(fileName, "disabledConnectionStrings"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PastingAValueThatEnabledCannotTakeWritesTheOtherFields()
+        Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
+            Dim grid As DataGridView = form.TableConnections
+            Clipboard.SetText("Typed1" & vbTab & "MySql.Data.MySqlClient" & vbTab & "Server=127.0.0.1")
+            grid.ClearSelection()
+            grid.CurrentCell = grid(form.ColumnEnable.Index, 1)
+            grid.CurrentCell.Selected = True
+            form.MenuItemEditPaste.PerformClick()
+            Dim row As DataRow = form.ConnectionStrings.Rows(1)
+            Assert.Equal({True, "MySql.Data.MySqlClient", "Server=127.0.0.1", "Data Source=srv;Initial Catalog=Orders;Integrated Security=SSPI"}, row.ItemArray.Skip(1).ToArray())
+            Assert.Equal(3, form.ConnectionStrings.Rows.Count)
         End Using
     End Sub
 
