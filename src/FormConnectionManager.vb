@@ -462,9 +462,9 @@ Public Class FormConnectionManager
     Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnProviderName.Index).Value = providerName
     Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnConnectionString.Index).Value = connectionString
     ' A row filled by the wizard is always enabled, and an empty name gets one generated with the
-    ' "New" prefix.
+    ' "New" prefix. The bound row is read: Mono's grid answers Nothing for each cell of its new row.
     Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnEnable.Index).Value = True
-    If GetCellStringValue(Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value) Is Nothing Then
+    If IsDBNull(CType(Me.TableConnections.Rows(rowIndex).DataBoundItem, DataRowView)("Name")) Then
       Me.TableConnections.Rows(rowIndex).Cells(Me.ColumnName.Index).Value = ConnectionConfiguration.GetNewName(Me.ConnectionStrings, "Name", "New")
     End If
 
@@ -590,6 +590,8 @@ Public Class FormConnectionManager
     If (e.RowIndex < 0) Then
       Return
     End If
+    ' The new row comes back once a key move within it has entered the next cell (see ProcessCmdKey).
+    If MonoNewRowPending Then Me.TableConnections.AllowUserToAddRows = True
 
     ' Mono enters its unbound placeholder first and then adds the new item, entering it again;
     ' the wizard waits for that row. Mono adds the item cleanly only when the current cell
@@ -656,7 +658,7 @@ Public Class FormConnectionManager
   ''' </summary>
   Private Sub TableConnections_CellEndEdit(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles TableConnections.CellEndEdit
     UpdateControls()
-    ' Mono's grid commits its new row when one of its cells is left by Tab or Enter, outside any
+    ' Mono's grid commits its new row when one of its cells is left by Enter or Up, outside any
     ' handler. The commit is made here first; a row it refuses gets the DataError message, stays
     ' while the grid ends the key with its row indexes, and is dropped then. A click commits the
     ' row again within the message loop, which shows the message.
@@ -714,23 +716,48 @@ Public Class FormConnectionManager
   ''' fails to commit: the null Name message, or the wizard again on its provider column.
   ''' </summary>
   Private Sub TableConnections_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TableConnections.MouseDown
-    Dim current As DataGridViewRow = Me.TableConnections.CurrentRow
-    Dim target As Integer = Me.TableConnections.HitTest(e.X, e.Y).RowIndex
-    If MonoNewRowEditing Is Nothing OrElse current Is Nothing OrElse target < 0 OrElse Me.TableConnections.IsCurrentCellInEditMode Then Return
-    Dim rowView As DataRowView = TryCast(current.DataBoundItem, DataRowView)
-    If rowView Is Nothing OrElse Not rowView.IsNew Then Return
-    If Not (IsDBNull(rowView("Name")) AndAlso IsDBNull(rowView("ProviderName")) AndAlso IsDBNull(rowView("ConnectionString")) AndAlso Not CBool(rowView("Enabled"))) Then Return
-    EndNewRowOfMonoGrid(True)
+    If Me.TableConnections.HitTest(e.X, e.Y).RowIndex >= 0 Then DropEmptyNewRowOfMonoGrid()
   End Sub
 
+  ''' <returns>True if the current row was Mono's empty new row and is dropped.</returns>
+  Private Function DropEmptyNewRowOfMonoGrid() As Boolean
+    Dim current As DataGridViewRow = Me.TableConnections.CurrentRow
+    If MonoNewRowEditing Is Nothing OrElse current Is Nothing OrElse Me.TableConnections.IsCurrentCellInEditMode Then Return False
+    Dim rowView As DataRowView = TryCast(current.DataBoundItem, DataRowView)
+    If rowView Is Nothing OrElse Not rowView.IsNew Then Return False
+    If Not (IsDBNull(rowView("Name")) AndAlso IsDBNull(rowView("ProviderName")) AndAlso IsDBNull(rowView("ConnectionString")) AndAlso Not CBool(rowView("Enabled"))) Then Return False
+    EndNewRowOfMonoGrid(True)
+    Return True
+  End Function
+
   ''' <summary>
-  ''' Drops the new row on Escape. Mono's grid cancels the row and then adds another item, which
-  ''' commits the cancelled one: the null Name error would end the program.
+  ''' Keys on Mono's pending new row. Escape drops the row: Mono's grid cancels it and then adds
+  ''' another item, which commits the cancelled one, and the null Name error would end the program.
+  ''' Up leaves the row as a click on the row above does. A move within the row keeps it open, as
+  ''' in the .NET grid: Mono's grid would commit it when the cell's edit ends, and cancel it when the
+  ''' cell was not edited, so the grid sees no new row until the next cell is entered.
   ''' </summary>
   Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
-    If keyData = Keys.Escape AndAlso Me.TableConnections.ContainsFocus AndAlso MonoNewRowPending Then
-      EndNewRowOfMonoGrid(True)
-      Return True
+    If Me.TableConnections.ContainsFocus AndAlso MonoNewRowPending Then
+      Dim address As Point = Me.TableConnections.CurrentCellAddress
+      Select Case keyData
+        Case Keys.Escape
+          EndNewRowOfMonoGrid(True)
+          Return True
+        Case Keys.Up
+          ' The dropped row's cells are gone, so the cell above is entered here.
+          If address.Y > 0 AndAlso DropEmptyNewRowOfMonoGrid() Then
+            Me.TableConnections.CurrentCell = Me.TableConnections(address.X, address.Y - 1)
+            Return True
+          End If
+        Case Keys.Tab, Keys.Shift Or Keys.Tab, Keys.Left, Keys.Right
+          ' Cleared for a moment, the pending flag keeps the grid from cancelling the cell's edit.
+          MonoNewRowEditing.SetValue(Me.TableConnections, False)
+          Me.TableConnections.AllowUserToAddRows = False
+          MonoNewRowEditing.SetValue(Me.TableConnections, True)
+          ' A key that moves no cell (the text box's caret) gets the new row back here.
+          BeginInvoke(New Action(Sub() Me.TableConnections.AllowUserToAddRows = True))
+      End Select
     End If
     Return MyBase.ProcessCmdKey(msg, keyData)
   End Function

@@ -191,6 +191,39 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub KeyMovesWithinTheNewRowRunTheWizardThereAndUpLeavesItWithoutAMessage()
+        Dim fileName As String = TempFile("app.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            Dim grid As DataGridView = form.TableConnections
+            ' The first wizard is finished, the second cancelled; a message box is closed.
+            Dim shown As New List(Of Form)
+            Using New Threading.Timer(Sub()
+                                          Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot form AndAlso f.IsHandleCreated AndAlso Not shown.Contains(f))
+                                          If box Is Nothing Then Return
+                                          shown.Add(box)
+                                          box.BeginInvoke(Sub()
+                                                              If shown.Count = 1 AndAlso TypeOf box Is FormConnect Then FinishWithMySql(CType(box, FormConnect))
+                                                              If box.Visible Then box.Close()
+                                                          End Sub)
+                                      End Sub, Nothing, 200, 200)
+                Click(grid, form.ColumnName.Index, grid.NewRowIndex)
+                grid.BeginEdit(True)
+                grid.EditingControl.Text = "Typed2"
+                PressKey(grid.EditingControl, Keys.Tab)
+                Click(grid, form.ColumnName.Index, grid.NewRowIndex)
+                PressKey(grid, Keys.Right)
+                grid.Focus()
+                PressKey(grid, Keys.Up)
+            End Using
+            Assert.Equal({"FormConnect", "FormConnect"}, shown.Select(Function(f) f.GetType().Name).ToArray())
+            Assert.Equal(New Point(form.ColumnProviderName.Index, 3), grid.CurrentCellAddress)
+            Assert.Equal(5, grid.Rows.Count)
+            form.MenuItemFileSave.PerformClick()
+        End Using
+        Assert.Equal({"Main", "Orders", "Typed2"}, Names(fileName, "connectionStrings"))
+    End Sub
+
+    <Fact>
     Public Sub AClickedEnabledBoxLeavesTheGridWholeForReopenAndNew()
         Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
             Dim grid As DataGridView = form.TableConnections

@@ -10,6 +10,12 @@ Friend Module TestSupport
         End Get
     End Property
 
+    Friend ReadOnly FinishWithMySql As Action(Of FormConnect) = Sub(wizard)
+                                                                   wizard.ConnectionData.Connection.SetConnectionString("MySql.Data.MySqlClient", MySqlTestConnection)
+                                                                   wizard.ButtonNext.PerformClick()
+                                                                   wizard.ButtonOK.PerformClick()
+                                                               End Sub
+
     Friend Function OpenForm(ByVal fileName As String) As FormConnectionManager
         Dim form As New FormConnectionManager()
         form.FileName = fileName
@@ -39,6 +45,15 @@ Friend Module TestSupport
         For Each name As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
             GetType(DataGridView).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {args})
         Next
+        Pump()
+    End Sub
+
+    ''' <summary>
+    ''' A key pressed on the control, as the message loop hands it on.
+    ''' </summary>
+    Friend Sub PressKey(ByVal control As Control, ByVal key As Keys)
+        Dim msg As Message = Message.Create(control.Handle, &H100, New IntPtr(key), IntPtr.Zero)
+        If Not control.PreProcessMessage(msg) Then GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {msg})
         Pump()
     End Sub
 

@@ -88,12 +88,6 @@ Public Class WizardTests
         Return OpenForm(TempFile("app.config", "<configuration><connectionStrings><add name=""Main"" connectionString=""Data Source=a"" providerName=""System.Data.SqlClient"" /></connectionStrings></configuration>"))
     End Function
 
-    Private Shared ReadOnly FinishWithMySql As Action(Of FormConnect) = Sub(wizard)
-                                                                            wizard.ConnectionData.Connection.SetConnectionString("MySql.Data.MySqlClient", MySqlTestConnection)
-                                                                            wizard.ButtonNext.PerformClick()
-                                                                            wizard.ButtonOK.PerformClick()
-                                                                        End Sub
-
     <Fact>
     Public Sub ChangeButtonRunsTheWizardOnTheRow()
         Using form As FormConnectionManager = ShowMainWindow()
