@@ -590,7 +590,7 @@ Public Class FormConnectionManager
     If (e.RowIndex < 0) Then
       Return
     End If
-    ' The new row comes back once a key move within it has entered the next cell (see ProcessCmdKey).
+    ' The new row comes back once a move within it has entered the next cell (see KeepNewRowOfMonoGridOpen).
     If MonoNewRowPending Then Me.TableConnections.AllowUserToAddRows = True
 
     ' Mono enters its unbound placeholder first and then adds the new item, entering it again;
@@ -660,8 +660,8 @@ Public Class FormConnectionManager
     UpdateControls()
     ' Mono's grid commits its new row when one of its cells is left by Enter or Up, outside any
     ' handler. The commit is made here first; a row it refuses gets the DataError message, stays
-    ' while the grid ends the key with its row indexes, and is dropped then. A click commits the
-    ' row again within the message loop, which shows the message.
+    ' while the grid ends the key with its row indexes, and is dropped then. A click on another row
+    ' commits the row again within the message loop, which shows the message.
     If MonoNewRowEditing Is Nothing OrElse Not Me.TableConnections.Rows(e.RowIndex).IsNewRow Then Return
     Dim rowView As DataRowView = CType(Me.TableConnections.Rows(e.RowIndex).DataBoundItem, DataRowView)
     Try
@@ -711,31 +711,57 @@ Public Class FormConnectionManager
   End Sub
 
   ''' <summary>
-  ''' Drops an empty new row when another row or another of its cells is clicked, as the .NET grid
-  ''' drops it when left. Mono's grid cancels it and starts another new row, which the click then
-  ''' fails to commit: the null Name message, or the wizard again on its provider column.
+  ''' A click moves the current cell as the keys do (see ProcessCmdKey): within Mono's pending new
+  ''' row the row stays open, and a click on another row ends it.
   ''' </summary>
   Private Sub TableConnections_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles TableConnections.MouseDown
-    If Me.TableConnections.HitTest(e.X, e.Y).RowIndex >= 0 Then DropEmptyNewRowOfMonoGrid()
+    Dim target As Integer = Me.TableConnections.HitTest(e.X, e.Y).RowIndex
+    If target < 0 OrElse Not MonoNewRowPending Then Return
+    If target = Me.TableConnections.CurrentCellAddress.Y Then KeepNewRowOfMonoGridOpen() Else LeaveNewRowOfMonoGrid()
   End Sub
 
-  ''' <returns>True if the current row was Mono's empty new row and is dropped.</returns>
-  Private Function DropEmptyNewRowOfMonoGrid() As Boolean
+  ''' <summary>
+  ''' Keeps Mono's pending new row open while the current cell moves within it, as in the .NET grid:
+  ''' Mono's grid would commit the row when the cell's edit ends, and cancel it when the cell was not
+  ''' edited. The grid sees no new row until the next cell is entered (see TableConnections_CellEnter);
+  ''' cleared for a moment, the pending flag keeps the grid from cancelling the cell's edit here.
+  ''' </summary>
+  Private Sub KeepNewRowOfMonoGridOpen()
+    MonoNewRowEditing.SetValue(Me.TableConnections, False)
+    Me.TableConnections.AllowUserToAddRows = False
+    MonoNewRowEditing.SetValue(Me.TableConnections, True)
+    ' A key or click that moves no cell (the text box's caret, the current cell) gets it back here.
+    BeginInvoke(New Action(Sub() Me.TableConnections.AllowUserToAddRows = True))
+  End Sub
+
+  ''' <summary>
+  ''' Ends Mono's pending new row when the current cell leaves it, as the .NET grid does: an empty
+  ''' row is dropped; another one is committed, or gets the DataError message and is dropped. Mono's
+  ''' grid cancels the row and starts another new row, which the move then fails to commit: the null
+  ''' Name message, or the wizard again on its provider column. A cell in edit mode is ended by the
+  ''' grid (see TableConnections_CellEndEdit).
+  ''' </summary>
+  ''' <returns>True if the current row was Mono's new row and is ended.</returns>
+  Private Function LeaveNewRowOfMonoGrid() As Boolean
     Dim current As DataGridViewRow = Me.TableConnections.CurrentRow
-    If MonoNewRowEditing Is Nothing OrElse current Is Nothing OrElse Me.TableConnections.IsCurrentCellInEditMode Then Return False
+    If current Is Nothing OrElse Me.TableConnections.IsCurrentCellInEditMode Then Return False
     Dim rowView As DataRowView = TryCast(current.DataBoundItem, DataRowView)
     If rowView Is Nothing OrElse Not rowView.IsNew Then Return False
-    If Not (IsDBNull(rowView("Name")) AndAlso IsDBNull(rowView("ProviderName")) AndAlso IsDBNull(rowView("ConnectionString")) AndAlso Not CBool(rowView("Enabled"))) Then Return False
-    EndNewRowOfMonoGrid(True)
+    Dim drop As Boolean = IsDBNull(rowView("Name")) AndAlso IsDBNull(rowView("ProviderName")) AndAlso IsDBNull(rowView("ConnectionString")) AndAlso Not CBool(rowView("Enabled"))
+    Try
+      If Not drop Then rowView.EndEdit()
+    Catch ex As DataException
+      TableConnections_DataError(Me.TableConnections, New DataGridViewDataErrorEventArgs(ex, Me.TableConnections.CurrentCellAddress.X, current.Index, DataGridViewDataErrorContexts.Commit))
+      drop = True
+    End Try
+    EndNewRowOfMonoGrid(drop)
     Return True
   End Function
 
   ''' <summary>
   ''' Keys on Mono's pending new row. Escape drops the row: Mono's grid cancels it and then adds
   ''' another item, which commits the cancelled one, and the null Name error would end the program.
-  ''' Up leaves the row as a click on the row above does. A move within the row keeps it open, as
-  ''' in the .NET grid: Mono's grid would commit it when the cell's edit ends, and cancel it when the
-  ''' cell was not edited, so the grid sees no new row until the next cell is entered.
+  ''' Up leaves the row; Tab, Shift+Tab, Left and Right move within it.
   ''' </summary>
   Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
     If Me.TableConnections.ContainsFocus AndAlso MonoNewRowPending Then
@@ -745,18 +771,13 @@ Public Class FormConnectionManager
           EndNewRowOfMonoGrid(True)
           Return True
         Case Keys.Up
-          ' The dropped row's cells are gone, so the cell above is entered here.
-          If address.Y > 0 AndAlso DropEmptyNewRowOfMonoGrid() Then
+          ' The ended row's cells are read again, so the cell above is entered here.
+          If address.Y > 0 AndAlso LeaveNewRowOfMonoGrid() Then
             Me.TableConnections.CurrentCell = Me.TableConnections(address.X, address.Y - 1)
             Return True
           End If
         Case Keys.Tab, Keys.Shift Or Keys.Tab, Keys.Left, Keys.Right
-          ' Cleared for a moment, the pending flag keeps the grid from cancelling the cell's edit.
-          MonoNewRowEditing.SetValue(Me.TableConnections, False)
-          Me.TableConnections.AllowUserToAddRows = False
-          MonoNewRowEditing.SetValue(Me.TableConnections, True)
-          ' A key that moves no cell (the text box's caret) gets the new row back here.
-          BeginInvoke(New Action(Sub() Me.TableConnections.AllowUserToAddRows = True))
+          KeepNewRowOfMonoGridOpen()
       End Select
     End If
     Return MyBase.ProcessCmdKey(msg, keyData)

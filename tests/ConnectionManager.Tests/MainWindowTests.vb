@@ -191,11 +191,11 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub KeyMovesWithinTheNewRowRunTheWizardThereAndUpLeavesItWithoutAMessage()
+    Public Sub KeyMovesWithinTheNewRowRunTheWizardThereAndUpEndsTheRow()
         Dim fileName As String = TempFile("app.config", Sample)
         Using form As FormConnectionManager = OpenForm(fileName)
             Dim grid As DataGridView = form.TableConnections
-            ' The first wizard is finished, the second cancelled; a message box is closed.
+            ' The first wizard is finished; any other wizard is cancelled, and a message box closed.
             Dim shown As New List(Of Form)
             Using New Threading.Timer(Sub()
                                           Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot form AndAlso f.IsHandleCreated AndAlso Not shown.Contains(f))
@@ -206,16 +206,23 @@ Public Class MainWindowTests
                                                               If box.Visible Then box.Close()
                                                           End Sub)
                                       End Sub, Nothing, 200, 200)
-                Click(grid, form.ColumnName.Index, grid.NewRowIndex)
-                grid.BeginEdit(True)
-                grid.EditingControl.Text = "Typed2"
-                PressKey(grid.EditingControl, Keys.Tab)
+                ' Tab from a typed name runs the wizard on that row.
+                For Each typed As String In {"Typed2", "Typed3"}
+                    Click(grid, form.ColumnName.Index, grid.NewRowIndex)
+                    grid.BeginEdit(True)
+                    grid.EditingControl.Text = typed
+                    PressKey(grid.EditingControl, Keys.Tab)
+                Next
+                ' Up leaves the cancelled row: the message, and the row is dropped.
+                grid.Focus()
+                PressKey(grid, Keys.Up)
                 Click(grid, form.ColumnName.Index, grid.NewRowIndex)
                 PressKey(grid, Keys.Right)
+                ' An empty row is dropped without a message.
                 grid.Focus()
                 PressKey(grid, Keys.Up)
             End Using
-            Assert.Equal({"FormConnect", "FormConnect"}, shown.Select(Function(f) f.GetType().Name).ToArray())
+            Assert.Equal({"FormConnect", "FormConnect", "MessageBoxForm", "FormConnect"}, shown.Select(Function(f) f.GetType().Name).ToArray())
             Assert.Equal(New Point(form.ColumnProviderName.Index, 3), grid.CurrentCellAddress)
             Assert.Equal(5, grid.Rows.Count)
             form.MenuItemFileSave.PerformClick()
