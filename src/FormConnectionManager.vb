@@ -761,24 +761,30 @@ Public Class FormConnectionManager
   ''' <summary>
   ''' Keys on Mono's pending new row. Escape drops the row: Mono's grid cancels it and then adds
   ''' another item, which commits the cancelled one, and the null Name error would end the program.
-  ''' Up leaves the row; Tab, Shift+Tab, Left and Right move within it.
+  ''' Up, and Shift+Tab from its first cell, leave the row; Tab, Shift+Tab, Left and Right move
+  ''' within it.
   ''' </summary>
   Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
     If Me.TableConnections.ContainsFocus AndAlso MonoNewRowPending Then
       Dim address As Point = Me.TableConnections.CurrentCellAddress
+      ' The column that the key enters in the row above.
+      Dim above As Integer = -1
       Select Case keyData
         Case Keys.Escape
           EndNewRowOfMonoGrid(True)
           Return True
         Case Keys.Up
-          ' The ended row's cells are read again, so the cell above is entered here.
-          If address.Y > 0 AndAlso LeaveNewRowOfMonoGrid() Then
-            Me.TableConnections.CurrentCell = Me.TableConnections(address.X, address.Y - 1)
-            Return True
-          End If
-        Case Keys.Tab, Keys.Shift Or Keys.Tab, Keys.Left, Keys.Right
+          above = address.X
+        Case Keys.Shift Or Keys.Tab
+          If address.X = 0 Then above = Me.TableConnections.ColumnCount - 1 Else KeepNewRowOfMonoGridOpen()
+        Case Keys.Tab, Keys.Left, Keys.Right
           KeepNewRowOfMonoGridOpen()
       End Select
+      ' The ended row's cells are read again, so the cell above is entered here.
+      If above >= 0 AndAlso address.Y > 0 AndAlso LeaveNewRowOfMonoGrid() Then
+        Me.TableConnections.CurrentCell = Me.TableConnections(above, address.Y - 1)
+        Return True
+      End If
     End If
     Return MyBase.ProcessCmdKey(msg, keyData)
   End Function
