@@ -761,8 +761,8 @@ Public Class FormConnectionManager
   ''' <summary>
   ''' Keys on Mono's pending new row. Escape drops the row: Mono's grid cancels it and then adds
   ''' another item, which commits the cancelled one, and the null Name error would end the program.
-  ''' Up, and Shift+Tab from its first cell, leave the row; Tab, Shift+Tab, Left and Right move
-  ''' within it.
+  ''' Up, and Shift+Tab from its first cell, leave the row; Tab, Shift+Tab, Left, Right, Home and
+  ''' End move within it.
   ''' </summary>
   Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
     If Me.TableConnections.ContainsFocus AndAlso MonoNewRowPending Then
@@ -777,7 +777,7 @@ Public Class FormConnectionManager
           above = address.X
         Case Keys.Shift Or Keys.Tab
           If address.X = 0 Then above = Me.TableConnections.ColumnCount - 1 Else KeepNewRowOfMonoGridOpen()
-        Case Keys.Tab, Keys.Left, Keys.Right
+        Case Keys.Tab, Keys.Left, Keys.Right, Keys.Home, Keys.End
           KeepNewRowOfMonoGridOpen()
       End Select
       ' The ended row's cells are read again, so the cell above is entered here.
