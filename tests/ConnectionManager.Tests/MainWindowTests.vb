@@ -183,8 +183,7 @@ Public Class MainWindowTests
             Click(grid, form.ColumnName.Index, grid.NewRowIndex)
             grid.BeginEdit(True)
             grid.EditingControl.Text = "Typed"
-            grid.EditingControl.PreProcessMessage(Message.Create(grid.EditingControl.Handle, &H100, New IntPtr(Keys.Escape), IntPtr.Zero))
-            Pump()
+            PressKey(grid.EditingControl, Keys.Escape)
             Assert.Null(form.ConnectionStrings.GetChanges())
             Assert.Equal(4, grid.Rows.Count)
         End Using
