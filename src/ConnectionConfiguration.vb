@@ -253,7 +253,7 @@ Public NotInheritable Class ConnectionConfiguration
     Friend Shared Function GetNewName(ByVal dt As DataTable, ByVal columnName As String, ByVal baseName As String) As String
         Dim existingNames As New HashSet(Of String)()
         For Each dr As DataRow In dt.Rows
-            If Not IsDBNull(dr(columnName)) Then
+            If dr.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(dr(columnName)) Then
                 existingNames.Add(CStr(dr(columnName)))
             End If
         Next

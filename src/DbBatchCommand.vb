@@ -78,7 +78,7 @@ Public Class DbBatchCommand
         Else
             ' Grows by 100 rows when the next row would fill the last slot. ReDim Preserve can
             ' only resize the last dimension, which is why rows are the second index.
-            If _RowCount + 1 = _Capacity Then
+            If _RowCount + 1 >= _Capacity Then
                 _Capacity += 100
                 ReDim Preserve _Data(_Parameters.Count - 1, _Capacity - 1)
             End If

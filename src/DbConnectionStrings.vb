@@ -399,12 +399,14 @@ Friend NotInheritable Class DbConnectionStrings
                 Select Case provider.ProviderType
                     Case DbProviderType.SqlServerCeNet
                         If Not String.IsNullOrEmpty(password) Then
-                            securityString = String.Format(Globalization.CultureInfo.InvariantCulture, ";Password={0}", password)
+                            Dim passwordPair As New Text.StringBuilder()
+                            Common.DbConnectionStringBuilder.AppendKeyValuePair(passwordPair, "Password", password)
+                            securityString = ";" & passwordPair.ToString()
                         Else
                             securityString = ""
                         End If
                     Case DbProviderType.SqlServerCeOleDb
-                        If Not String.IsNullOrEmpty(userName) Then
+                        If Not String.IsNullOrEmpty(password) Then
                             securityString = String.Format(Globalization.CultureInfo.InvariantCulture, ";SSCE:Database Password={0}", password)
                         Else
                             securityString = ""

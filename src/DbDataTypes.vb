@@ -329,7 +329,7 @@ Public Class DbDataTypes
                             Dim s As String = CStr(excelValue).Replace("'", "''")
                             ' Quotes are doubled first, then the text is split into pieces of at
                             ' most 4000 characters joined with ||, e.g. 9000 characters give 4000
-                            ' || 4000 || 1000.
+                            ' || 4000 || 1000. A cut never falls inside a CR LF or a doubled quote.
                             Dim RemainderLength As Integer
                             Dim result As New StringBuilder()
                             Dim nextpart As Integer = 0
@@ -339,6 +339,10 @@ Public Class DbDataTypes
                                     RemainderLength = 4000
                                 End If
                                 If nextpart + RemainderLength < s.Length AndAlso s.Substring(nextpart + RemainderLength, 1) = vbLf AndAlso s.Substring(nextpart + RemainderLength - 1, 1) = vbCr Then
+                                    RemainderLength = RemainderLength - 1
+                                End If
+                                ' An odd run of quotes at the cut would split a doubled quote.
+                                If nextpart + RemainderLength < s.Length AndAlso (RemainderLength - s.Substring(nextpart, RemainderLength).TrimEnd("'"c).Length) Mod 2 = 1 Then
                                     RemainderLength = RemainderLength - 1
                                 End If
                                 If result.Length > 0 Then

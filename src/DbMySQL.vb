@@ -146,9 +146,8 @@ Friend NotInheritable Class DbMySQL
 
     Friend Shared Function ParseParamList(paramList As String) As IList(Of ParameterData)
         Dim pdList As New List(Of ParameterData)()
-        ' Carriage returns and tabs become spaces so declarations can be split into words on
-        ' spaces.
-        Dim pr As String = paramList.Trim().Replace(vbCr, " ").Replace(vbCrLf, " ").Replace(vbTab, " ")
+        ' Line ends and tabs become spaces so declarations can be split into words on spaces.
+        Dim pr As String = paramList.Trim().Replace(vbCr, " ").Replace(vbLf, " ").Replace(vbTab, " ")
         Dim posStart As Integer = 0
         Dim posP As Integer = pr.IndexOf("("c)
         Dim posCloseP As Integer = pr.IndexOf(")"c)

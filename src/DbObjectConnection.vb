@@ -29,7 +29,7 @@ Public Class DbObjectConnection
 
     ''' <summary>
     ''' Without listeners, the cached strings are cleared at once, except while SetConnectionString
-    ''' runs or for the ExcelConnectionString name, and nothing is queued. With listeners, names are
+    ''' runs or for the two connection string names, and nothing is queued. With listeners, names are
     ''' queued while a connection string is being applied. Any other change clears the cache and
     ''' raises the property, then both connection string names.
     ''' </summary>
@@ -39,7 +39,7 @@ Public Class DbObjectConnection
         If PropertyChangedEvent Is Nothing Then
             ' Nothing to raise; no listeners.
             If (Not Me.ConnectionStringChanging AndAlso _
-                    Not String.Equals(propertyName, "ExcelConnectionString", _
+                    Not propertyName.EndsWith("ConnectionString", _
                     StringComparison.Ordinal)) Then
                 ' No one is going to update the connection string,
                 ' so we need to do it here...
@@ -54,9 +54,9 @@ Public Class DbObjectConnection
             Return
         End If
 
-        ' ExcelConnectionString acts as the flush signal. Queued names are raised first, in the
-        ' order they were set, then both string names. The cache is left untouched here.
-        If (String.Equals(propertyName, "ExcelConnectionString", _
+        ' Either connection string name acts as the flush signal. Queued names are raised first, in
+        ' the order they were set, then both string names. The cache is left untouched here.
+        If (propertyName.EndsWith("ConnectionString", _
                 StringComparison.Ordinal)) Then
             ' The queue can hold a name more than once, for example when the UserName and Password
             ' setters each change IntegratedSecurity. Every entry is raised.

@@ -410,7 +410,8 @@ Public NotInheritable Class DbSqlConnect
     End Function
 
     Private Shared Function CorrectConnectionCertificate(connection As Global.System.Data.Common.DbConnection) As Boolean
-        Dim trustServerCertificateOptions As String() = New String() {";TrustServerCertificate=True", ";Encrypt=Yes", ";SSCE:Encrypt Database=True"}
+        ' An untrusted certificate never drops encryption: only TrustServerCertificate is removed.
+        Dim trustServerCertificateOptions As String() = New String() {";TrustServerCertificate=True"}
         For Each [option] As String In trustServerCertificateOptions
             ' Same rule as CorrectConnectionEncrypt: only the first listed option present is
             ' removed, and the connection string must be assignable, which means the connection is

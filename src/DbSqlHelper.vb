@@ -179,8 +179,8 @@ Public NotInheritable Class DbSqlHelper
         command = command.TrimEnd()
 
         ' GO is removed before the semicolon, so "x; GO" reduces to "x". The match is
-        ' case-insensitive on the last two characters.
-        If command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) Then
+        ' case-insensitive, and GO must stand alone after a space or ";".
+        If command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) AndAlso (command.Length = 2 OrElse Char.IsWhiteSpace(command, command.Length - 3) OrElse command(command.Length - 3) = ";"c) Then
             command = command.Substring(0, command.Length - 2).TrimEnd()
         End If
 
@@ -206,7 +206,7 @@ Public NotInheritable Class DbSqlHelper
          Then
             Return command
         ElseIf command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) _
-         Then
+            AndAlso (command.Length = 2 OrElse Char.IsWhiteSpace(command, command.Length - 3) OrElse command(command.Length - 3) = ";"c) Then
             Return command
         End If
 
@@ -227,7 +227,7 @@ Public NotInheritable Class DbSqlHelper
          Then
             Return (command + Microsoft.VisualBasic.vbCrLf)
         ElseIf command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) _
-         Then
+            AndAlso (command.Length = 2 OrElse Char.IsWhiteSpace(command, command.Length - 3) OrElse command(command.Length - 3) = ";"c) Then
             Return (command + Microsoft.VisualBasic.vbCrLf)
         End If
 
@@ -556,6 +556,7 @@ Public NotInheritable Class DbSqlHelper
                     errorMessage = "Enter a date value"
                     Return False
                 ElseIf dt.Date <> dt Then
+                    errorMessage = "Enter a date value"
                     Return False
                 End If
                 excelValue = dt
@@ -567,6 +568,7 @@ Public NotInheritable Class DbSqlHelper
                     errorMessage = "Enter a time value"
                     Return False
                 ElseIf dt.Date <> Nothing AndAlso dt.Date <> OleMinDate Then
+                    errorMessage = "Enter a time value"
                     Return False
                 End If
                 excelValue = dt
@@ -593,15 +595,15 @@ Public NotInheritable Class DbSqlHelper
 
             Case DbExcelType.VariantType
                 Dim dt As Date
-                ' Date is tried before number. The text is then reparsed as the type detected
-                ' from the parsed value, so time-only text ends as TimeType and a midnight
-                ' date as DateType. GetValueExcelType never returns VariantType for a Date or
-                ' Double, so the recursion is one level deep.
-                If TryParseDateTime(ribbonValue, dt) Then
+                ' Text that reads as a number is a number; other text is tried as a date first. The
+                ' text is then reparsed as the type detected from the parsed value, so time-only text
+                ' ends as TimeType and a midnight date as DateType. GetValueExcelType never returns
+                ' VariantType for a Date or Double, so the recursion is one level deep.
+                Dim dbl As Double
+                If Not TryParseDouble(ribbonValue, dbl) AndAlso TryParseDateTime(ribbonValue, dt) Then
                     Return TryRibbonValueToExcelValue(ribbonValue, GetValueExcelType(dt), excelValue, errorMessage)
                 End If
 
-                Dim dbl As Double
                 If TryParseDouble(ribbonValue, dbl) Then
                     Return TryRibbonValueToExcelValue(ribbonValue, GetValueExcelType(dbl), excelValue, errorMessage)
                 End If

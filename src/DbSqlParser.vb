@@ -88,8 +88,8 @@ Public NotInheritable Class DbSqlParser
 			End If
 
 			' This drops an alias written without AS, as long as the last space is not inside
-			' brackets. "dbo.Orders o" becomes "dbo.Orders".
-			If result.LastIndexOf(" "c) > result.LastIndexOf("]"c) Then
+			' brackets or quotes. "dbo.Orders o" becomes "dbo.Orders".
+			If result.LastIndexOf(" "c) > result.LastIndexOfAny({"]"c, """"c, "`"c}) Then
 				result = result.Substring(0, result.LastIndexOf(" "c)).TrimEnd()
 			End If
 			' Traiter le cas au niveau des ; en fin de select  
@@ -111,9 +111,7 @@ Public NotInheritable Class DbSqlParser
 			result = result.Substring(result.IndexOf(" "c) + 1).TrimStart()
 			If result.IndexOf("("c) > 0 Then
 				result = result.Substring(0, result.IndexOf("("c)).TrimEnd()
-			Else
-				' This cut needs END somewhere in the text. Without it, IndexOf returns -1 and
-				' Substring throws.
+			ElseIf result.IndexOf("END", StringComparison.OrdinalIgnoreCase) >= 0 Then
 				result = result.Substring(0, result.IndexOf("END", StringComparison.OrdinalIgnoreCase)).TrimEnd()
 			End If
 		ElseIf result.StartsWith("CALL", StringComparison.OrdinalIgnoreCase) Then
@@ -231,11 +229,12 @@ Public NotInheritable Class DbSqlParser
 		Dim replace As Boolean
 		While index >= 0
 			sb.Append(command.Substring(startIndex, index - startIndex))
-			' LastIndexOf searches backwards from the match. "= NULL" is kept only when a SET
+			' The searches go backwards from the match. "= NULL" is kept only when the word SET
 			' comes before it with no WHERE, FROM or SELECT in between, which is an assignment.
 			' "UPDATE t SET a = NULL WHERE b = NULL" becomes "UPDATE t SET a = NULL WHERE b IS
 			' NULL".
-			Dim i As Integer = command.LastIndexOf("SET", index, StringComparison.OrdinalIgnoreCase)
+			Dim setMatch As Match = Regex.Match(command.Substring(0, index), "\bSET\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+			Dim i As Integer = If(setMatch.Success, setMatch.Index, -1)
 			replace = (i >= 0)
 			If replace Then
 				For Each keyword As String In New String() {"WHERE", "FROM", "SELECT"}
@@ -773,8 +772,8 @@ Public NotInheritable Class DbSqlParser
 		commandFormat = commandFormat.Replace(ControlChars.Cr, " "c).Replace(Chr(10), " "c).Replace(ControlChars.Tab, " "c) & " //"
 		commandText = commandText.Replace(ControlChars.Cr, " "c).Replace(Chr(10), " "c).Replace(ControlChars.Tab, " "c) & " //"
 		' temporaire
-		Dim tps_CommandFormat As String = commandFormat.Replace("  ", " ")
-		Dim tps_commandText As String = commandText.Replace("  ", " ")
+		Dim tps_CommandFormat As String = System.Text.RegularExpressions.Regex.Replace(commandFormat, " {2,}", " ")
+		Dim tps_commandText As String = System.Text.RegularExpressions.Regex.Replace(commandText, " {2,}", " ")
 
 		Dim regex As New Regex(parameterPattern)
 		' This becomes 1 when group 0 is wider than group 1, meaning the pattern also matches one

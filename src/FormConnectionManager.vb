@@ -257,8 +257,9 @@ Public Class FormConnectionManager
     ' Check data format and save if needed before application close.
     If (Not ConfirmFileClose()) Then
       ' The changes check runs before CancelCurrentEdit below, which discards the row being
-      ' edited.
+      ' edited; a cancelled close keeps it.
       e.Cancel = True
+      Return
     End If
 
     ' DataSource is Nothing when Load stopped for an admin restart, and the BindingContext lookup
@@ -523,8 +524,10 @@ Public Class FormConnectionManager
         connectionString = data.Connection.DatabaseConnectionString
       Catch ex As ArgumentException
         MsgBox(ex.Message)
+        Return False
       Catch ex As DataException
         MsgBox(ex.Message)
+        Return False
       End Try
     End Using
 

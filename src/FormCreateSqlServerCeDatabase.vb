@@ -52,7 +52,7 @@ Public Class FormCreateSqlServerCeDatabase
             End If
 
             If Not String.IsNullOrEmpty(Password) Then
-                sb.AppendFormat(CultureInfo.InvariantCulture, ";Password={0}", Password)
+                Common.DbConnectionStringBuilder.AppendKeyValuePair(sb, "Password", Password)
             End If
 
             Return sb.ToString()

@@ -107,7 +107,7 @@ Public NotInheritable Class FormService
 
         If width < availableSpace.Width - 100 Then
             form.Width = width
-            table.Columns(wideColIdx).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+            If table.ColumnCount > 0 Then table.Columns(wideColIdx).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         Else
             form.Width = availableSpace.Width - 100
 

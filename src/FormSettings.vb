@@ -122,12 +122,14 @@ Public Class FormSettings
       Return
     End If
     Dim s As Screen
-    ' The size is capped to the working area of the screen holding the saved location. For
-    ' example, 2560x1440 on a 1920x1040 area becomes 1920x1040.
+    ' The size is capped to the working area of the screen nearest the saved location, and the
+    ' location moved into it. For example, 2560x1440 on a 1920x1040 area becomes 1920x1040.
     s = Screen.FromPoint(location)
     Dim r As Rectangle = s.WorkingArea
     size.Width = CInt(Math.Min(size.Width, r.Width))
     size.Height = CInt(Math.Min(size.Height, r.Height))
+    location.X = Math.Max(r.Left, Math.Min(location.X, r.Right - size.Width))
+    location.Y = Math.Max(r.Top, Math.Min(location.Y, r.Bottom - size.Height))
     f.Location = location
     f.Size = size
   End Sub
@@ -151,7 +153,6 @@ Public Class FormSettings
       ' Minimized is restored as Maximized as well, so a form never opens minimized.
       If fw <> FormWindowState.Normal Then
         form.WindowState = FormWindowState.Maximized
-        Return
       Else
         ' Normal must be set before Location and Size, or the bounds would apply to a different
         ' window state.
@@ -159,7 +160,7 @@ Public Class FormSettings
       End If
       Dim location As Point = CType([Default]("Location"), Point)
       Dim size As Size = CType([Default]("Size"), Size)
-      SetFormSizeAndLocation(form, location, size)
+      If fw = FormWindowState.Normal Then SetFormSizeAndLocation(form, location, size)
 
       'restore datagridviews in form
       For Each c As Control In form.Controls

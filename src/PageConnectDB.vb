@@ -499,7 +499,7 @@ Partial Public Class PageConnectDB : Inherits PageBase : Implements INotifyPrope
         Set(ByVal value As Boolean)
             ' Assigns only on a real change, because each IntegratedSecurity change raises
             ' PropertyChanged and starts a connection test.
-            If ConnectionData.Connection.IntegratedSecurity = Not value Then
+            If ConnectionData.Connection.IntegratedSecurity <> Not value Then
                 ConnectionData.Connection.IntegratedSecurity = Not value
             End If
         End Set
@@ -994,6 +994,8 @@ Partial Public Class PageConnectDB : Inherits PageBase : Implements INotifyPrope
         ' 'server=...;database=...', then normal connecton should not contain the DSN.
         ' it is expected that normal connection fails and connetion to the default database succeeds
 
+        Dim db As String = ConnectionData.Connection.Database
+
         ' connection to database - it is better to use specified database
         If Me.TestConnection(False, -1) <> DbExecuteStatus.Ok Then
             If String.IsNullOrEmpty(ConnectionData.Connection.Database) _
@@ -1006,11 +1008,10 @@ Partial Public Class PageConnectDB : Inherits PageBase : Implements INotifyPrope
 
             If Me.TestConnection(False, -1) <> DbExecuteStatus.Ok _
                 AndAlso Not ConnectionData.Connection.IsSqlAzure Then
+                ConnectionData.Connection.Database = db
                 Exit Sub
             End If
         End If
-
-        Dim db As String = ConnectionData.Connection.Database
 
         Try
             ' Databases are loaded with an empty database name. The caller's value is always put

@@ -291,24 +291,28 @@ Public NotInheritable Class DbSqlScriptParser
 
                         ' Example with the default prefix: "-- print done\r\nSELECT 1" adds
                         ' the message "done" and leaves "SELECT 1" to be parsed.
-                        oracleMessage = trimedLine.Substring(internalMessageCommand.Length + 1, nextNonEmptyIndex - internalMessageCommand.Length - 1)
+                        oracleMessage = trimedLine.Substring(internalMessageCommand.Length + 1, Math.Max(0, nextNonEmptyIndex - internalMessageCommand.Length - 1))
                         dbCommands.Add(New DbExecuteCommand() With {.IsInternal = True, .CommandText = oracleMessage})
                         commands(index) = trimedLine.Substring(nextNonEmptyIndex + 1).TrimStart()
                     Else
-                        oracleMessage = commands(index).Substring(internalMessageCommand.Length + 1)
+                        oracleMessage = commands(index).Substring(Math.Min(internalMessageCommand.Length + 1, commands(index).Length))
                         dbCommands.Add(New DbExecuteCommand() With {.IsInternal = True, .CommandText = oracleMessage})
                         index += 1
                     End If
 
                 ElseIf hasTerminator AndAlso trimedLine.StartsWith(batchTerminator2, StringComparison.OrdinalIgnoreCase) Then
 
-                    ' A directive with no argument, or with no space after the keyword, turns
-                    ' custom delimiter handling off.
-                    If trimedLine.Length = batchTerminator2.Length OrElse trimedLine.IndexOf(" "c, batchTerminator2.Length) < 0 Then
+                    ' A directive with no argument, or with no space after the keyword on its
+                    ' line, turns custom delimiter handling off; the lines after it are parsed.
+                    If trimedLine.Length = batchTerminator2.Length OrElse trimedLine.IndexOf(" "c, batchTerminator2.Length, If(nextNonEmptyIndex < 0, trimedLine.Length, nextNonEmptyIndex) - batchTerminator2.Length) < 0 Then
 
                         updateHandled = Nothing
                         needHandleUpdate = False
-                        index += 1
+                        If nextNonEmptyIndex > 0 Then
+                            commands(index) = trimedLine.Substring(nextNonEmptyIndex + 1).TrimStart()
+                        Else
+                            index += 1
+                        End If
 
                     ElseIf nextNonEmptyIndex > 0 Then
                         ' Example: "DELIMITER $$\r\nCREATE ..." sets updateHandled to "$$" and

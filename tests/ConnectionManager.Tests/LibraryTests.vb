@@ -84,6 +84,12 @@ Public Class LibraryTests
         Assert.Contains("END", commands(2).CommandText)
         Assert.Equal("SELECT a FROM t", commands(3).CommandText)
 
+        ' A print line with no text, before more SQL or at the end; a delimiter line with no argument.
+        commands = DbSqlScriptParser.ParseStandardScriptToCommands("-- print" & vbCrLf & "SELECT 1" & vbCrLf & "GO" & vbCrLf & "-- print", "GO", Nothing)
+        Assert.Equal({"", "SELECT 1"}, commands.Select(Function(c) c.CommandText))
+        commands = DbSqlScriptParser.ParseStandardScriptToCommands("DELIMITER" & vbCrLf & "SELECT 1 FROM t;" & vbCrLf, ";", Nothing)
+        Assert.Equal({"SELECT 1 FROM t"}, commands.Select(Function(c) c.CommandText))
+
         Assert.True(DbExecuteCommand.IsCommentOnly("-- one" & vbCrLf & "-- two"))
         Assert.False(DbExecuteCommand.IsCommentOnly("-- one" & vbCrLf & "SELECT 1"))
     End Sub
@@ -93,6 +99,8 @@ Public Class LibraryTests
         Assert.Equal("Order Details", DbSqlParser.GetQueryObjectFromCommandText("SELECT * FROM [Order Details] od WHERE od.ID = 1"))
         Assert.Equal("dbo.Orders", DbSqlParser.GetQueryObjectFromCommandText("SELECT * FROM dbo.Orders AS o"))
         Assert.Null(DbSqlParser.GetQueryObjectFromCommandText("SELECT a FROM t1 JOIN t2 ON t1.id = t2.id"))
+        Assert.Equal("Order Details", DbSqlParser.GetQueryObjectFromCommandText("SELECT * FROM ""Order Details"""))
+        Assert.Equal("TRANSACTION", DbSqlParser.GetQueryObjectFromCommandText("BEGIN TRANSACTION"))
 
         Dim fields As New List(Of String)
         DbSqlParser.ParseSelectFields("SELECT id, name AS n, [Order Date] FROM dbo.Orders", fields)
@@ -100,6 +108,9 @@ Public Class LibraryTests
 
         Dim values As New Dictionary(Of String, String)
         DbSqlParser.ExtractParameterValues("EXEC dbo.usp_Orders @id, @name", DbServerFactory.GetServer(DbServerType.SqlServer).SqlParameterPattern, "EXEC dbo.usp_Orders 5, 'abc'", values)
+        Assert.Equal({"5", "'abc'"}, {values("id"), values("name")})
+        values.Clear()
+        DbSqlParser.ExtractParameterValues("EXEC dbo.usp_Orders" & vbCrLf & "    @id, @name", DbServerFactory.GetServer(DbServerType.SqlServer).SqlParameterPattern, "EXEC dbo.usp_Orders 5, 'abc'", values)
         Assert.Equal({"5", "'abc'"}, {values("id"), values("name")})
     End Sub
 
@@ -118,6 +129,10 @@ Public Class LibraryTests
         Assert.True(DbSqlHelper.TryParseInteger("42", number))
         Assert.Equal(42, number)
         Assert.False(DbSqlHelper.TryParseInteger("4x", number))
+        Dim value As Object = Nothing
+        Assert.True(DbSqlHelper.TryRibbonValueToExcelValue("1.5", DbExcelType.VariantType, value, Nothing))
+        Assert.Equal(1.5, value)
+        Assert.Equal("SELECT * FROM Bingo", DbSqlHelper.FormatExcelSqlCommandEnd("SELECT * FROM Bingo"))
     End Sub
 
     <Fact>
@@ -131,6 +146,7 @@ Public Class LibraryTests
             form.Controls.Add(grid)
             form.Show()
             FormService.ResizeFormByDataGridView(form, grid)
+            FormService.ResizeFormAndDataGridViewColumns(form, New DataGridView())
             Assert.True(form.Height > 150)
             Assert.True(grid.Columns(0).Width > TextRenderer.MeasureText(New String("x"c, 40), grid.Font).Width)
 

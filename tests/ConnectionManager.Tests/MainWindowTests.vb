@@ -56,6 +56,21 @@ Public Class MainWindowTests
             Assert.Equal({"Orders", "Shop"}, Names(fileName, "connectionStrings").OrderBy(Function(n) n).ToArray())
             Assert.Null(Names(fileName, "disabledConnectionStrings"))
             Assert.Equal(2, form.ConnectionStrings.Rows.Count)
+
+            ' Cancel on the closing prompt keeps the window and the row being edited.
+            form.ConnectionStrings.Rows(1).Delete()
+            Dim edited As DataRowView = CType(form.TableConnections.Rows(0).DataBoundItem, DataRowView)
+            edited.BeginEdit()
+            edited("Name") = "Typed"
+            Using New Threading.Timer(Sub()
+                                          Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                                          If box IsNot Nothing AndAlso box.IsHandleCreated Then box.BeginInvoke(Sub() box.Controls.OfType(Of Button)().First(Function(b) b.Text = "Cancel").PerformClick())
+                                      End Sub, Nothing, 200, 200)
+                form.Close()
+            End Using
+            Assert.False(form.IsDisposed)
+            Assert.Equal("Typed", edited("Name"))
+            form.ConnectionStrings.RejectChanges()
         End Using
     End Sub
 
@@ -378,6 +393,27 @@ Public Class MainWindowTests
             FormSettings.LoadFormState(form)
             Assert.Equal(New Rectangle(40, 50, 420, 310), form.Bounds)
             Assert.Equal(77, form.Grid.Columns(0).Width)
+            ' A location off every screen is brought back onto the screen.
+            form.Show()
+            form.Location = New Point(9000, 9000)
+            FormSettings.SaveFormState(form)
+        End Using
+        Using form As New GridForm()
+            form.StartPosition = FormStartPosition.Manual
+            FormSettings.LoadFormState(form)
+            Assert.True(Screen.FromPoint(form.Location).WorkingArea.Contains(form.Bounds))
+            ' A maximized window gets its column widths back too.
+        End Using
+        Using form As New GridForm()
+            FormSettings.LoadFormState(form)
+            form.Grid.Columns(0).Width = 66
+            form.WindowState = FormWindowState.Maximized
+            FormSettings.SaveFormState(form)
+        End Using
+        Using form As New GridForm()
+            FormSettings.LoadFormState(form)
+            Assert.Equal(FormWindowState.Maximized, form.WindowState)
+            Assert.Equal(66, form.Grid.Columns(0).Width)
         End Using
     End Sub
 

@@ -32,6 +32,12 @@ Public Class ServerTests
         Dim ce As DbObjectConnection = Parse("System.Data.SqlServerCe.4.0", "Data Source=C:\data\a.sdf;Password=pw")
         Assert.Equal({Nothing, "C:\data\a.sdf", "pw"}, {ce.Server, ce.FileName, ce.Password})
         Assert.Equal("Data Source=C:\data\a.sdf;Password=pw", ce.DatabaseConnectionString)
+        Dim ceOleDb As DbObjectConnection = Parse(Nothing, "Provider=Microsoft.SQLSERVER.CE.OLEDB.4.0;Data Source=C:\data\a.sdf;SSCE:Database Password=pw")
+        Assert.Contains(";SSCE:Database Password=pw", ceOleDb.DatabaseConnectionString)
+
+        ' Keys of an OData string that are not parsed are kept.
+        Dim odata As String = "Service Document Url=http://host/svc;TargetVersion=2"
+        Assert.Equal(odata, Parse(DbProviders.WebProvider.ProviderName, odata).ExcelConnectionString)
     End Sub
 
     <Fact>
@@ -77,5 +83,8 @@ Public Class ServerTests
         Dim oracle As DbDataTypes = DbServerFactory.GetServer(DbServerType.Oracle).DataTypes
         Dim text As String = New String("a"c, 3999) & vbCrLf & "b"
         Assert.Equal("'" & New String("a"c, 3999) & "' || '" & vbCrLf & "b'", oracle.ExcelValueToSqlValue(text, oracle.GetDataTypeProperties("VARCHAR2")))
+        ' A doubled quote is not split between two pieces.
+        text = New String("a"c, 3999) & "'b"
+        Assert.Equal("'" & New String("a"c, 3999) & "' || '''b'", oracle.ExcelValueToSqlValue(text, oracle.GetDataTypeProperties("VARCHAR2")))
     End Sub
 End Class

@@ -63,8 +63,8 @@ Public Class SqlCeTests
             wizard.ButtonNext.PerformClick()
             Pump()
             Dim create As Action(Of FormCreateSqlServerCeDatabase) = Sub(form)
-                                                                          form.TextBoxPassword.Text = "Pw123"
-                                                                          form.TextBoxConfirmPassword.Text = "Pw123"
+                                                                          form.TextBoxPassword.Text = "Pw;123"
+                                                                          form.TextBoxConfirmPassword.Text = "Pw;123"
                                                                           form.ValidateChildren()
                                                                           form.ButtonOK.PerformClick()
                                                                       End Sub
@@ -77,7 +77,7 @@ Public Class SqlCeTests
             Assert.True(IO.File.Exists(fileName & ".sdf"))
             Assert.True(wizard.ButtonOK.Enabled)
             wizard.ButtonOK.PerformClick()
-            Assert.Equal("Data Source=" & fileName & ".sdf;Password=Pw123", wizard.ConnectionData.Connection.DatabaseConnectionString)
+            Assert.Equal("Data Source=" & fileName & ".sdf;Password=""Pw;123""", wizard.ConnectionData.Connection.DatabaseConnectionString)
         End Using
     End Sub
 End Class

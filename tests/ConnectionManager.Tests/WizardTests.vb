@@ -13,10 +13,17 @@ Public Class WizardTests
             Assert.False(wizard.ButtonOK.Enabled)
             wizard.ButtonNext.PerformClick()
             Pump()
+            Dim combo As ComboBox = CType(wizard.PanelPages.Controls(1), PageConnectDB).ComboBoxDatabase
             wizard.ButtonOK.PerformClick()
             Assert.Equal(DialogResult.OK, wizard.DialogResult)
             Assert.Equal("MySql.Data.MySqlClient", wizard.ConnectionData.Connection.DatabaseProvider.ProviderName)
             Assert.EndsWith(";Database=cmtest", wizard.ConnectionData.Connection.DatabaseConnectionString)
+
+            ' The database list of a database that cannot be opened keeps that database.
+            wizard.ConnectionData.Connection.Database = "cm_missing"
+            GetType(ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(combo, {EventArgs.Empty})
+            Assert.Contains("cmtest", combo.Items.Cast(Of Object)().Select(Function(item) combo.GetItemText(item)))
+            Assert.Equal("cm_missing", wizard.ConnectionData.Connection.Database)
         End Using
     End Sub
 
@@ -137,6 +144,15 @@ Public Class WizardTests
                 Click(form.TableConnections, form.ColumnProviderName.Index, form.TableConnections.NewRowIndex)
             End Using
             Assert.Equal("New1", form.ConnectionStrings.Rows.Cast(Of DataRow)().Single()("Name"))
+        End Using
+
+        ' A deleted row does not stop the name from being generated.
+        Using form As FormConnectionManager = ShowMainWindow()
+            form.ConnectionStrings.Rows(0).Delete()
+            Using OnWizards(FinishWithMySql)
+                Click(form.TableConnections, form.ColumnProviderName.Index, form.TableConnections.NewRowIndex)
+            End Using
+            Assert.Equal("New1", form.ConnectionStrings.Rows(1)("Name"))
         End Using
     End Sub
 End Class
