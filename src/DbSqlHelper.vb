@@ -171,6 +171,13 @@ Public NotInheritable Class DbSqlHelper
 #End Region
 
 #Region "Excel"
+    ''' <summary>
+    ''' True for text ending in the word GO, in any case, after a space or ";" or alone.
+    ''' </summary>
+    Private Shared Function EndsWithGo(ByVal command As String) As Boolean
+        Return command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) AndAlso (command.Length = 2 OrElse Char.IsWhiteSpace(command, command.Length - 3) OrElse command(command.Length - 3) = ";"c)
+    End Function
+
     Public Shared Function FormatExcelSqlCommandEnd(ByVal command As String) As String
         If String.IsNullOrEmpty(command) Then
             Return command
@@ -178,9 +185,8 @@ Public NotInheritable Class DbSqlHelper
 
         command = command.TrimEnd()
 
-        ' GO is removed before the semicolon, so "x; GO" reduces to "x". The match is
-        ' case-insensitive, and GO must stand alone after a space or ";".
-        If command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) AndAlso (command.Length = 2 OrElse Char.IsWhiteSpace(command, command.Length - 3) OrElse command(command.Length - 3) = ";"c) Then
+        ' GO is removed before the semicolon, so "x; GO" reduces to "x".
+        If EndsWithGo(command) Then
             command = command.Substring(0, command.Length - 2).TrimEnd()
         End If
 
@@ -205,8 +211,7 @@ Public NotInheritable Class DbSqlHelper
         If command.EndsWith(";", StringComparison.Ordinal) _
          Then
             Return command
-        ElseIf command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) _
-            AndAlso (command.Length = 2 OrElse Char.IsWhiteSpace(command, command.Length - 3) OrElse command(command.Length - 3) = ";"c) Then
+        ElseIf EndsWithGo(command) Then
             Return command
         End If
 
@@ -226,8 +231,7 @@ Public NotInheritable Class DbSqlHelper
         If command.EndsWith(";", StringComparison.Ordinal) _
          Then
             Return (command + Microsoft.VisualBasic.vbCrLf)
-        ElseIf command.EndsWith("GO", StringComparison.OrdinalIgnoreCase) _
-            AndAlso (command.Length = 2 OrElse Char.IsWhiteSpace(command, command.Length - 3) OrElse command(command.Length - 3) = ";"c) Then
+        ElseIf EndsWithGo(command) Then
             Return (command + Microsoft.VisualBasic.vbCrLf)
         End If
 
@@ -600,11 +604,12 @@ Public NotInheritable Class DbSqlHelper
                 ' ends as TimeType and a midnight date as DateType. GetValueExcelType never returns
                 ' VariantType for a Date or Double, so the recursion is one level deep.
                 Dim dbl As Double
-                If Not TryParseDouble(ribbonValue, dbl) AndAlso TryParseDateTime(ribbonValue, dt) Then
+                Dim isNumber As Boolean = TryParseDouble(ribbonValue, dbl)
+                If Not isNumber AndAlso TryParseDateTime(ribbonValue, dt) Then
                     Return TryRibbonValueToExcelValue(ribbonValue, GetValueExcelType(dt), excelValue, errorMessage)
                 End If
 
-                If TryParseDouble(ribbonValue, dbl) Then
+                If isNumber Then
                     Return TryRibbonValueToExcelValue(ribbonValue, GetValueExcelType(dbl), excelValue, errorMessage)
                 End If
 
