@@ -343,7 +343,7 @@ Public Class DbObjectConnection
             If (Not DbProvider.Equals(Me._Provider, value)) Then
                 ' Nothing is replaced by the provider GetProvider returns for no name, so the
                 ' getters that read _Provider.Server are not handed Nothing from here.
-                Me._Provider = If(value IsNot Nothing, value, DbProviders.GetProvider(CType(Nothing, String)))
+                Me._Provider = If(value IsNot Nothing, value, DbProviders.GetProvider(Nothing))
                 ' Set the connection string according to the new provider...
                 Me.NotifyPropertyChanged("Provider")
             End If

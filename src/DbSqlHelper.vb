@@ -648,13 +648,13 @@ Public NotInheritable Class DbSqlHelper
         End If
 
         Dim excelValue As Object = Nothing
-        Dim error1 As String = Nothing
+        Dim errorMessage As String = Nothing
 
         ' A failed conversion becomes an InvalidCastException carrying the message.
-        If TryRibbonValueToExcelValue(ribbonValue, excelType, excelValue, error1) Then
+        If TryRibbonValueToExcelValue(ribbonValue, excelType, excelValue, errorMessage) Then
             Return excelValue
         Else
-            Throw New InvalidCastException(error1)
+            Throw New InvalidCastException(errorMessage)
         End If
     End Function
 

@@ -105,7 +105,7 @@ Public Class FormConnectionManager
 
     If (argumentList.Count > 0) Then
       ' Only the first file name is used, and any others are ignored.
-      Me.FileName = CType(argumentList(0), String)
+      Me.FileName = argumentList(0)
     End If
 
     ' Check for options
@@ -322,9 +322,9 @@ Public Class FormConnectionManager
       Case 0
         Return Nothing
       Case 1
-        Return "UserDataProtectionConfigurationProvider"
+        Return ConnectionConfiguration.UserProtectionConfigurationProvider
       Case 2
-        Return "DataProtectionConfigurationProvider"
+        Return ConnectionConfiguration.DataProtectionConfigurationProvider
       Case 3
         Return customProvider
       Case Else
@@ -339,9 +339,9 @@ Public Class FormConnectionManager
     Else
       ' The comparison is ordinal and case-sensitive, so a name that differs only in case counts
       ' as a custom provider (index 3).
-      If (String.Equals(providerName, "UserDataProtectionConfigurationProvider")) Then
+      If (String.Equals(providerName, ConnectionConfiguration.UserProtectionConfigurationProvider)) Then
         Return 1
-      ElseIf (String.Equals(providerName, "DataProtectionConfigurationProvider")) Then
+      ElseIf (String.Equals(providerName, ConnectionConfiguration.DataProtectionConfigurationProvider)) Then
         Return 2
       Else
         Return 3

@@ -126,8 +126,8 @@ Public Class FormSettings
     ' location moved into it. For example, 2560x1440 on a 1920x1040 area becomes 1920x1040.
     s = Screen.FromPoint(location)
     Dim r As Rectangle = s.WorkingArea
-    size.Width = CInt(Math.Min(size.Width, r.Width))
-    size.Height = CInt(Math.Min(size.Height, r.Height))
+    size.Width = Math.Min(size.Width, r.Width)
+    size.Height = Math.Min(size.Height, r.Height)
     location.X = Math.Max(r.Left, Math.Min(location.X, r.Right - size.Width))
     location.Y = Math.Max(r.Top, Math.Min(location.Y, r.Bottom - size.Height))
     f.Location = location

@@ -179,9 +179,8 @@ Partial Public Class PageConnectDB : Inherits PageBase : Implements INotifyPrope
 
         ' The following controls are diabled by some options when wizard page is loaded
         ComboBoxServer.Enabled = Me.ServerEnabled
-        ' A ComboBoxStyle value of 1 is DropDown and 0 is Simple, so a disabled server box is
-        ' shown in Simple style.
-        ComboBoxServer.DropDownStyle = CType(IIf(ComboBoxServer.Enabled, 1, 0), ComboBoxStyle)
+        ' A disabled server box is shown in Simple style.
+        ComboBoxServer.DropDownStyle = If(ComboBoxServer.Enabled, ComboBoxStyle.DropDown, ComboBoxStyle.Simple)
         RadioButtonWindowsAuth.Enabled = Me.IntegratedSecurityEnabled
         RadioButtonNativeAuth.Enabled = Me.NativeSecurityEnabled
 
@@ -222,10 +221,10 @@ Partial Public Class PageConnectDB : Inherits PageBase : Implements INotifyPrope
         End If
 
         ' database box cannot be edited by the user if database is discoverable
-        ComboBoxDatabase.DropDownStyle = CType(IIf( _
+        ComboBoxDatabase.DropDownStyle = If( _
             serverObject.IsDatabaseDiscoverable _
             , ComboBoxStyle.DropDownList _
-            , ComboBoxStyle.DropDown), ComboBoxStyle)
+            , ComboBoxStyle.DropDown)
 
         ' The Create Database button is offered only for SQL Server Compact Edition.
         ButtonCreateDatabase.Visible = (serverObject.ServerType = DbServerType.SqlServerCE)

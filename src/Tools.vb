@@ -247,22 +247,22 @@ Public NotInheritable Class DbSqlScriptParser
             End If
         Loop
 
-        Dim batchTerminator2 As String = Nothing
+        Dim delimiterCommand As String = Nothing
         ' Detects a delimiter directive at the start of the script or at the start of a line
         ' after CRLF. All three keywords are checked, and a later match replaces an earlier
         ' one. In a script with only LF line breaks, the directive is found only when the
         ' script starts with it.
         For Each Item In {"DELIMITER", "--#SET TERMINATOR", "SET DELIMITER"}
             If query.IndexOf(vbCrLf & Item, StringComparison.OrdinalIgnoreCase) >= 0 Then
-                batchTerminator2 = Item
+                delimiterCommand = Item
             ElseIf query.StartsWith(Item, StringComparison.OrdinalIgnoreCase) Then
-                batchTerminator2 = Item
+                delimiterCommand = Item
             End If
         Next
 
-        Dim updateHandled As String = Nothing
+        Dim customDelimiter As String = Nothing
         Dim nextNonEmptyIndex As Integer
-        Dim needHandleUpdate As Boolean = False, hasTerminator As Boolean = Not String.IsNullOrEmpty(batchTerminator2)
+        Dim useCustomDelimiter As Boolean = False, hasDelimiterCommand As Boolean = Not String.IsNullOrEmpty(delimiterCommand)
         Dim dbCommands As New List(Of DbExecuteCommand)
 
         Dim sb As New System.Text.StringBuilder()
@@ -271,7 +271,7 @@ Public NotInheritable Class DbSqlScriptParser
         Dim TerminatorChars As Char() = {vbCr.Chars(0), vbLf.Chars(0)}
         Dim index As Integer = 0, ind2 As Integer, oracleMessage As String
         Do While index < commands.Count
-            If Not needHandleUpdate Then commands(index) = commands(index).Trim()
+            If Not useCustomDelimiter Then commands(index) = commands(index).Trim()
 
             trimedLine = commands(index)
             If trimedLine.Length = 0 Then
@@ -300,14 +300,14 @@ Public NotInheritable Class DbSqlScriptParser
                         index += 1
                     End If
 
-                ElseIf hasTerminator AndAlso trimedLine.StartsWith(batchTerminator2, StringComparison.OrdinalIgnoreCase) Then
+                ElseIf hasDelimiterCommand AndAlso trimedLine.StartsWith(delimiterCommand, StringComparison.OrdinalIgnoreCase) Then
 
                     ' A directive with no argument, or with no space after the keyword on its
                     ' line, turns custom delimiter handling off; the lines after it are parsed.
-                    If trimedLine.Length = batchTerminator2.Length OrElse trimedLine.IndexOf(" "c, batchTerminator2.Length, If(nextNonEmptyIndex < 0, trimedLine.Length, nextNonEmptyIndex) - batchTerminator2.Length) < 0 Then
+                    If trimedLine.Length = delimiterCommand.Length OrElse trimedLine.IndexOf(" "c, delimiterCommand.Length, If(nextNonEmptyIndex < 0, trimedLine.Length, nextNonEmptyIndex) - delimiterCommand.Length) < 0 Then
 
-                        updateHandled = Nothing
-                        needHandleUpdate = False
+                        customDelimiter = Nothing
+                        useCustomDelimiter = False
                         If nextNonEmptyIndex > 0 Then
                             commands(index) = trimedLine.Substring(nextNonEmptyIndex + 1).TrimStart()
                         Else
@@ -315,19 +315,19 @@ Public NotInheritable Class DbSqlScriptParser
                         End If
 
                     ElseIf nextNonEmptyIndex > 0 Then
-                        ' Example: "DELIMITER $$\r\nCREATE ..." sets updateHandled to "$$" and
+                        ' Example: "DELIMITER $$\r\nCREATE ..." sets customDelimiter to "$$" and
                         ' continues with "CREATE ...". A delimiter of ";" turns the handling
                         ' off.
-                        updateHandled = trimedLine.Substring(0, nextNonEmptyIndex).TrimEnd().Substring(trimedLine.IndexOf(" "c, batchTerminator2.Length)).TrimStart()
-                        needHandleUpdate = Not updateHandled = ";"
+                        customDelimiter = trimedLine.Substring(0, nextNonEmptyIndex).TrimEnd().Substring(trimedLine.IndexOf(" "c, delimiterCommand.Length)).TrimStart()
+                        useCustomDelimiter = Not customDelimiter = ";"
                         commands(index) = trimedLine.Substring(nextNonEmptyIndex + 1).TrimStart()
                     Else
-                        updateHandled = trimedLine.Substring(trimedLine.IndexOf(" "c, batchTerminator2.Length)).TrimStart()
-                        If String.IsNullOrEmpty(updateHandled) Then
-                            updateHandled = Nothing
-                            needHandleUpdate = False
+                        customDelimiter = trimedLine.Substring(trimedLine.IndexOf(" "c, delimiterCommand.Length)).TrimStart()
+                        If String.IsNullOrEmpty(customDelimiter) Then
+                            customDelimiter = Nothing
+                            useCustomDelimiter = False
                         Else
-                            needHandleUpdate = True
+                            useCustomDelimiter = True
                         End If
                         index += 1
                     End If
@@ -336,7 +336,7 @@ Public NotInheritable Class DbSqlScriptParser
 
                     ' A line starting with the custom delimiter closes the block built up so
                     ' far.
-                    If needHandleUpdate AndAlso trimedLine.StartsWith(updateHandled, StringComparison.Ordinal) Then
+                    If useCustomDelimiter AndAlso trimedLine.StartsWith(customDelimiter, StringComparison.Ordinal) Then
 
                         If sb.Length > 0 Then
                             dbCommands.Add(New DbExecuteCommand() With {.CommandText = sb.ToString()})
@@ -349,18 +349,18 @@ Public NotInheritable Class DbSqlScriptParser
                             index += 1
                         End If
                     Else
-                        If hasTerminator Then
+                        If hasDelimiterCommand Then
                             ' Finds the custom delimiter where it ends a line, in any case.
                             ' When the script has no directive, ind2 stays 0, which keeps the
                             ' next test False.
-                            ind2 = trimedLine.IndexOf(updateHandled & vbCr, StringComparison.OrdinalIgnoreCase)
+                            ind2 = trimedLine.IndexOf(customDelimiter & vbCr, StringComparison.OrdinalIgnoreCase)
                             If ind2 < 0 Then
-                                ind2 = trimedLine.IndexOf(updateHandled & vbLf, StringComparison.OrdinalIgnoreCase)
+                                ind2 = trimedLine.IndexOf(customDelimiter & vbLf, StringComparison.OrdinalIgnoreCase)
                             End If
                         Else
                             ind2 = 0
                         End If
-                        If needHandleUpdate AndAlso ind2 > 0 Then
+                        If useCustomDelimiter AndAlso ind2 > 0 Then
 
                             sb.Append(trimedLine.Substring(0, ind2).TrimEnd())
                             dbCommands.Add(New DbExecuteCommand() With {.CommandText = sb.ToString()})
@@ -368,8 +368,8 @@ Public NotInheritable Class DbSqlScriptParser
 
                             ' Skips the delimiter and the one line-end character after it, and
                             ' the rest is parsed as a new piece.
-                            commands(index) = trimedLine.Substring(ind2 + updateHandled.Length + 1).TrimStart()
-                        ElseIf needHandleUpdate Then
+                            commands(index) = trimedLine.Substring(ind2 + customDelimiter.Length + 1).TrimStart()
+                        ElseIf useCustomDelimiter Then
                             ' The batch parser removed the terminator at each line end, so
                             ' pieces inside a custom delimited block are joined back with ";"
                             ' and a line break.
@@ -730,18 +730,18 @@ Friend NotInheritable Class ConfigurationHelper
     End Function
     Friend Shared Function ParseBoolean(s As String, defaultValue As Boolean) As Boolean
         If s Is Nothing Then Return defaultValue
-        Dim Value As Boolean
+        Dim boolValue As Boolean
 
         ' Accepts "true" or "false" in any case. Otherwise an integer greater than zero is
         ' True, so "1" is True and "0" or "-1" is False. Anything else gives defaultValue.
-        If [Boolean].TryParse(s, Value) Then
+        If [Boolean].TryParse(s, boolValue) Then
 
-            Return Value
+            Return boolValue
         Else
-            Dim Value2 As Integer
+            Dim intValue As Integer
 
-            If Integer.TryParse(s, Value2) Then
-                Return Value2 > 0
+            If Integer.TryParse(s, intValue) Then
+                Return intValue > 0
             End If
             Return defaultValue
         End If
