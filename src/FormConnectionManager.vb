@@ -602,6 +602,9 @@ Public Class FormConnectionManager
     ' above: no cell is current while the item is added, and ConnectionStrings_CurrentChanged
     ' enters it then. The grid adds no item before it is bound.
     If Me.TableConnections.Rows(e.RowIndex).DataBoundItem Is Nothing Then
+      ' A deletion enters the row after the deleted one once the list has lost its item; the
+      ' deletion ends there.
+      If Not Me.TableConnections.Rows(e.RowIndex).IsNewRow Then Return
       If e.RowIndex > 0 Then Me.TableConnections.CurrentCell = Me.TableConnections.Rows(e.RowIndex - 1).Cells(e.ColumnIndex)
       If e.RowIndex = 0 AndAlso Me.TableConnections.DataSource IsNot Nothing Then
         Me.MonoNewRowColumn = e.ColumnIndex
@@ -703,7 +706,7 @@ Public Class FormConnectionManager
   ''' </summary>
   Private Sub Application_ThreadException(ByVal sender As Object, ByVal e As Threading.ThreadExceptionEventArgs)
     If Me.IsDisposed Then Return
-    Dim args As New DataGridViewDataErrorEventArgs(e.Exception, 0, 0, DataGridViewDataErrorContexts.Commit)
+    Dim args As New DataGridViewDataErrorEventArgs(e.Exception, 0, 0, DataGridViewDataErrorContexts.Commit) With {.ThrowException = True}
     TableConnections_DataError(Me.TableConnections, args)
     If args.ThrowException Then
       Console.WriteLine(e.Exception)
@@ -788,6 +791,11 @@ Public Class FormConnectionManager
         Me.TableConnections.CurrentCell = Me.TableConnections(above, address.Y - 1)
         Return True
       End If
+    End If
+    ' Mono's grid would delete the selected rows itself, without leaving out its new row.
+    If keyData = Keys.Delete AndAlso Me.TableConnections.Focused AndAlso MonoNewRowEditing IsNot Nothing AndAlso Me.TableConnections.SelectedRows.Count > 0 Then
+      DeleteSelectedRows()
+      Return True
     End If
     Return MyBase.ProcessCmdKey(msg, keyData)
   End Function
@@ -971,18 +979,28 @@ Public Class FormConnectionManager
     ElseIf Me.TableConnections.SelectedRows.Count > 0 Then
       ' Copy to clipboard table data
       CopyToClipboard(Me.TableConnections)
-      ' Remove selected lines from list
-      For Each dataGridViewRow As DataGridViewRow In Me.TableConnections.SelectedRows
-        If (Not dataGridViewRow.IsNewRow) Then
-          ' The bound item is deleted: Mono's Rows.Remove takes only the grid row away.
-          CType(dataGridViewRow.DataBoundItem, DataRowView).Delete()
-        End If
-      Next
+      DeleteSelectedRows()
       Me.TableConnections.ClearSelection()
       ' Cell (0, 0) exists even when every data row was cut, because the placeholder row is never
       ' removed.
       Me.TableConnections(0, 0).Selected = True
     End If
+  End Sub
+
+  ''' <summary>
+  ''' Removes the selected lines from the list. Mono's grid moves the current cell off a deleted row
+  ''' to the next one; on its new row it starts another row in the middle of the deletion and leaves
+  ''' the current cell on the deleted row, so the new row is left out meanwhile.
+  ''' </summary>
+  Private Sub DeleteSelectedRows()
+    Me.TableConnections.AllowUserToAddRows = MonoNewRowEditing Is Nothing
+    For Each dataGridViewRow As DataGridViewRow In Me.TableConnections.SelectedRows
+      If (Not dataGridViewRow.IsNewRow) Then
+        ' The bound item is deleted: Mono's Rows.Remove takes only the grid row away.
+        CType(dataGridViewRow.DataBoundItem, DataRowView).Delete()
+      End If
+    Next
+    Me.TableConnections.AllowUserToAddRows = True
   End Sub
 
   ''' <summary>

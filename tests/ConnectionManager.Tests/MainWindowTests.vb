@@ -294,6 +294,38 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub DeletingAndCuttingPastedRowsLeaveTheGridWholeForClicksAndSave()
+        Dim fileName As String = TempFile("app.config", Sample)
+        Using form As FormConnectionManager = OpenForm(fileName)
+            Dim grid As DataGridView = form.TableConnections
+            form.Activate()
+            Click(grid, form.ColumnEnable.Index, grid.NewRowIndex)
+            Clipboard.SetText("True" & vbTab & "PasteA" & vbTab & "MySql.Data.MySqlClient" & vbTab & "Server=127.0.0.1" & vbCrLf &
+                              "False" & vbTab & "PasteB" & vbTab & "System.Data.SqlClient" & vbTab & "Data Source=b")
+            form.MenuItemEditPaste.PerformClick()
+            ' Delete on PasteA while PasteB, the last row, is current.
+            grid.ClearSelection()
+            grid.Rows(3).Selected = True
+            grid.Focus()
+            PressKey(grid, Keys.Delete)
+            Click(grid, form.ColumnName.Index, 0)
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Main", "Orders"}, Names(fileName, "connectionStrings"))
+            Assert.Equal({"Old", "PasteB"}, Names(fileName, "disabledConnectionStrings"))
+
+            ' Cut on the current last row.
+            Click(grid, form.ColumnName.Index, 3)
+            grid.ClearSelection()
+            grid.Rows(3).Selected = True
+            form.MenuItemEditCut.PerformClick()
+            Click(grid, form.ColumnName.Index, 0)
+            form.MenuItemFileSave.PerformClick()
+            Assert.Equal({"Old"}, Names(fileName, "disabledConnectionStrings"))
+            Assert.Equal(form.ConnectionStrings.Rows.Count + 1, grid.Rows.Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PastingAValueThatEnabledCannotTakeWritesTheOtherFields()
         Using form As FormConnectionManager = OpenForm(TempFile("app.config", Sample))
             Dim grid As DataGridView = form.TableConnections
