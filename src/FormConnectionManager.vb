@@ -602,8 +602,8 @@ Public Class FormConnectionManager
     ' above: no cell is current while the item is added, and ConnectionStrings_CurrentChanged
     ' enters it then. The grid adds no item before it is bound.
     If Me.TableConnections.Rows(e.RowIndex).DataBoundItem Is Nothing Then
-      ' A deletion enters the row after the deleted one once the list has lost its item; the
-      ' deletion ends there.
+      ' Another row lacks its item only while a deletion moves the current cell past the end of
+      ' the shortened list; the cell stays there.
       If Not Me.TableConnections.Rows(e.RowIndex).IsNewRow Then Return
       If e.RowIndex > 0 Then Me.TableConnections.CurrentCell = Me.TableConnections.Rows(e.RowIndex - 1).Cells(e.ColumnIndex)
       If e.RowIndex = 0 AndAlso Me.TableConnections.DataSource IsNot Nothing Then
